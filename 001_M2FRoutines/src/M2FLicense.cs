@@ -269,7 +269,7 @@ namespace M2FRoutines
 
                 if (m_License == null)
                 {
-                    m_License = (License)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("38274C84-23EE-4463-BC2C-D88E3CAC65FA")));
+                    m_License = new LicenseClass();
                 }
 
                 result = m_License;
