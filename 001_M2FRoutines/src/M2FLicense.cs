@@ -34,7 +34,25 @@ namespace M2FRoutines
             TMailToFileVriend = (int)Non_Bit_5,
             TMailToFileRelatie = (int)Non_Bit_6,
             TMailToFileEasy = (int)Verify_Bit_5,
-            TMailToFileSaveAs = (int)Verify_Bit_6
+            TMailToFileSaveAs = (int)Verify_Bit_6,
+            // The names the add-in (004) uses for the same editions.
+            MTFLic_DEMO = TMailToFileDemo,
+            MTFLic_EASYWARE = TMailToFileEasyWare,
+            MTFLic_FULL = TMailToFileFull,
+            MTFLic_DOCMAN = TMailToFileDocMan,
+            MTFLic_Free = TMailToFileVriend,
+            MTFLic_ClientReference = TMailToFileRelatie,
+            MTFLic_EASY = TMailToFileEasy,
+            MTFLic_SaveAs = TMailToFileSaveAs,
+            // Editions of the other packagings that the add-in compares with; the licence
+            // component answers none of them for MailToFile, so each has a value of its own.
+            XLFullVersion = 16,
+            XLMTFTrial = 32,
+            XLVNTrial = 64,
+            HTMTShareware = 256,
+            HTMTLite = 512,
+            HTMTOLLite = 1024,
+            CocoSec = 2048
         }
 
         private License m_License;
@@ -284,4 +302,11 @@ namespace M2FRoutines
             return result;
         }
     } // M2FLicense
+
+    // Licence kinds of other products that the add-in compares with M2FLicense's answer
+    // (REG.MailToFileLicense); none is an edition of TMailToFileLicense, so none is ever answered.
+    public enum CgLicType { Corporate = 8192, Advanced = 16384, SingleUser = 32768, Developer = 65536 }
+    public enum LicType { LtdEdition = 262144, FullVersion = 524288, Personal = 1048576, Expired = 2097152 }
+    public enum LicenseType { Registered = 4194304, Freeware = 8388608, Tryout = 16777216, OEM = 33554432 }
+    public enum ulLicType { StyleToolsOnly = 67108864 }
 }
