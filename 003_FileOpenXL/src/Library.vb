@@ -1396,7 +1396,7 @@ Module Library
    Friend Function PropReader() As DSOFile.OleDocumentProperties
       Try
          If m_PropReader Is Nothing Then
-            m_PropReader = DirectCast(System.Activator.CreateInstance(Runtime.InteropServices.Marshal.GetTypeFromCLSID(New Guid("58968145-CF05-4341-995F-2EE093F6ABA3"))), DSOFile.OleDocumentProperties)
+            m_PropReader = New DSOFile.OleDocumentProperties
          End If
 
          Return m_PropReader

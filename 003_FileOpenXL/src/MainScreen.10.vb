@@ -25,7 +25,7 @@ Partial Public Class MainScreen
 
         ' Test mode is on only when the setting is exactly "True". Any other value opens message
         ' files instead.
-        If INIRegistryLib.GetRegINIValue(INIRegistryLib.RegType.AlleVik_SETTINGS, "Test", "") = "True" Then
+        If INIRegistryLib.GetRegINIValue(INIRegistryLib.RegType.MailToFile_SETTINGS, "Test", "") = "True" Then
 
             Dim FName As String = "Allevik_Update_InformationNL.txt"
 
@@ -513,7 +513,7 @@ Partial Public Class MainScreen
             Dim PfadName As String = FullNameMsgXml.Substring(0, i)
             Dim MsgName As String = FullNameMsgXml.Substring(i + 1)
             ' The gzip index is expected in the same folder as the message file.
-            FI = New FileInfo(PfadName + "\allevikindex.xml.gz")
+            FI = New FileInfo(PfadName + "\" + MailToFileXmlMail_File)
             If Not FI.Exists Then Return False
 
             ' Returns Nothing on any read error. zipData.Root then throws, and the method returns
@@ -523,7 +523,7 @@ Partial Public Class MainScreen
             Dim MailToDeleteRef As Xml.Linq.XElement = Nothing
             ' Entries match on file name only, not on full path, and every matching entry is
             ' removed.
-            Dim IT As IEnumerable(Of Xml.Linq.XElement) = zipData.Root.Elements(Xml.Linq.XName.Get("MailItem", "")).Where(Function(xEl) xEl.Element(Xml.Linq.XName.Get("FileName", "")).Value = MsgName)
+            Dim IT As IEnumerable(Of Xml.Linq.XElement) = zipData.Root.Elements(Xml.Linq.XName.Get("MailItem", "")).Where(Function(xEl) xEl.Element(Xml.Linq.XName.Get("mi_MsgFile", "")).Value.Split("\"c).Last = MsgName)
 
             Dim Flag As Boolean = False
             For Each MailToDelete As Xml.Linq.XElement In IT
@@ -630,7 +630,7 @@ Partial Public Class MainScreen
                 .Columns.Add("mi_To", GetType(String))
                 .Columns.Add("mi_CC", GetType(String))
                 .Columns.Add("mi_BCC", GetType(String))
-                .Columns.Add("mi_AlleVik", GetType(String))
+                .Columns.Add("mi_MailToFile", GetType(String))
                 .Columns.Add("mi_InOut", GetType(String))
                 .Columns.Add("mi_OutlookVersion", GetType(String))
                 .Columns.Add("mi_WindowsVersion", GetType(String))
@@ -652,7 +652,7 @@ Partial Public Class MainScreen
         Try
             With TableIn
                 ' Values are positional and must follow the column order set in MakeNewDataTable.
-                .Rows.Add(Msg.FullName, Msg.MailID, Msg.Title, Msg.Subject, Msg.From, Msg.Too, Msg.CC, Msg.BCC, Msg.AlleVik, Msg.InOut, Msg.OutlookVersion, Msg.WindowsVersion, Msg.Attachments, Msg.Ref, Msg.Database, Msg.Body, Msg.Conversation)
+                .Rows.Add(Msg.FullName, Msg.MailID, Msg.Title, Msg.Subject, Msg.From, Msg.Too, Msg.CC, Msg.BCC, Msg.MailToFile, Msg.InOut, Msg.OutlookVersion, Msg.WindowsVersion, Msg.Attachments, Msg.Ref, Msg.Database, Msg.Body, Msg.Conversation)
                 Return TableIn
             End With
         Catch

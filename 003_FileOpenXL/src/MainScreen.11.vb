@@ -147,6 +147,5 @@ Partial Public Class MainScreen
         NotXml
     End Enum
 
-    Private Delegate Sub SafeSetActiveWnd(ByVal wHandle As IntPtr)
 
 End Class

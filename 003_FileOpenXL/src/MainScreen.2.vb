@@ -26,6 +26,7 @@ Partial Public Class MainScreen
             iResult = Library.SetFormProp(Me.Handle)
             'Create the SplashScreen
             _sScreen = New FOSplashScreen
+            _sScreen.Show()
             LoadSettings()
             Logger.Log("Settings loaded")
             tv.Sort()

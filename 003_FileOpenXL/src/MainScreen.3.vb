@@ -743,6 +743,7 @@ Partial Public Class MainScreen
 #Region "Fields"
 
     Private ad As InfoForm
+    Private ac As FOSplashScreen
 
 #End Region
 

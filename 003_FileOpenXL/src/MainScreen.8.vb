@@ -234,6 +234,23 @@ Partial Public Class MainScreen
         End Try
     End Function
 
+    ''' <summary>
+    ''' True when a folder at or below StartDir has a path (below StartDir) that contains Text,
+    ''' matched as FindInSubdir does.
+    ''' </summary>
+    Private Function MyFindInFolders(ByVal StartDir As String, ByVal Text As String) As Boolean
+        Try
+            Dim Root As String = GetDir(StartDir, False)
+            For Each d As String In IO.Directory.GetDirectories(Root, "*", IO.SearchOption.AllDirectories)
+                If FindInSubdir(d.Substring(Root.Length), Text) Then Return True
+            Next
+            Return False
+        Catch ex As Exception
+            Logger.Error_("MyFindInFolders", ex.Message)
+            Return False
+        End Try
+    End Function
+
     Private Sub QueryToDatagrid()
         Try
             '*** Finally, create the datatable in the datagridview from the new rows
