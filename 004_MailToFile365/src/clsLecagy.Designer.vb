@@ -36,23 +36,23 @@ Partial Class clsLecagy
         'lblWindowsFolder
         '
         Me.lblWindowsFolder.AutoSize = True
-        Me.lblWindowsFolder.Location = New System.Drawing.Point(12, 15)
+        Me.lblWindowsFolder.Location = New System.Drawing.Point(12, 12)
         Me.lblWindowsFolder.Name = "lblWindowsFolder"
         Me.lblWindowsFolder.TabIndex = 0
         Me.lblWindowsFolder.Text = "Windows folder:"
         '
         'txtWindowsFolder
         '
-        Me.txtWindowsFolder.Location = New System.Drawing.Point(110, 12)
+        Me.txtWindowsFolder.Location = New System.Drawing.Point(12, 31)
         Me.txtWindowsFolder.Name = "txtWindowsFolder"
-        Me.txtWindowsFolder.Size = New System.Drawing.Size(240, 20)
+        Me.txtWindowsFolder.Size = New System.Drawing.Size(340, 20)
         Me.txtWindowsFolder.TabIndex = 1
         '
         'btnBrowse
         '
-        Me.btnBrowse.Location = New System.Drawing.Point(356, 10)
+        Me.btnBrowse.Location = New System.Drawing.Point(358, 29)
         Me.btnBrowse.Name = "btnBrowse"
-        Me.btnBrowse.Size = New System.Drawing.Size(90, 23)
+        Me.btnBrowse.Size = New System.Drawing.Size(110, 23)
         Me.btnBrowse.TabIndex = 2
         Me.btnBrowse.Text = "Browse..."
         Me.btnBrowse.UseVisualStyleBackColor = True
@@ -62,7 +62,7 @@ Partial Class clsLecagy
         Me.chkSubdirs.AutoSize = True
         Me.chkSubdirs.CheckState = System.Windows.Forms.CheckState.Checked
         Me.chkSubdirs.Checked = True
-        Me.chkSubdirs.Location = New System.Drawing.Point(110, 42)
+        Me.chkSubdirs.Location = New System.Drawing.Point(12, 64)
         Me.chkSubdirs.Name = "chkSubdirs"
         Me.chkSubdirs.TabIndex = 3
         Me.chkSubdirs.Text = "Include subfolders"
@@ -71,7 +71,7 @@ Partial Class clsLecagy
         'chkFast
         '
         Me.chkFast.AutoSize = True
-        Me.chkFast.Location = New System.Drawing.Point(110, 66)
+        Me.chkFast.Location = New System.Drawing.Point(12, 88)
         Me.chkFast.Name = "chkFast"
         Me.chkFast.TabIndex = 4
         Me.chkFast.Text = "Fast"
@@ -80,7 +80,7 @@ Partial Class clsLecagy
         'chkFiles
         '
         Me.chkFiles.AutoSize = True
-        Me.chkFiles.Location = New System.Drawing.Point(110, 90)
+        Me.chkFiles.Location = New System.Drawing.Point(12, 112)
         Me.chkFiles.Name = "chkFiles"
         Me.chkFiles.TabIndex = 5
         Me.chkFiles.Text = "Files"
@@ -89,7 +89,7 @@ Partial Class clsLecagy
         'chkAttachments
         '
         Me.chkAttachments.AutoSize = True
-        Me.chkAttachments.Location = New System.Drawing.Point(110, 114)
+        Me.chkAttachments.Location = New System.Drawing.Point(12, 136)
         Me.chkAttachments.Name = "chkAttachments"
         Me.chkAttachments.TabIndex = 6
         Me.chkAttachments.Text = "Save attachments"
@@ -97,7 +97,7 @@ Partial Class clsLecagy
         '
         'btnOK
         '
-        Me.btnOK.Location = New System.Drawing.Point(290, 148)
+        Me.btnOK.Location = New System.Drawing.Point(312, 172)
         Me.btnOK.Name = "btnOK"
         Me.btnOK.Size = New System.Drawing.Size(75, 23)
         Me.btnOK.TabIndex = 7
@@ -106,7 +106,7 @@ Partial Class clsLecagy
         '
         'btnCancel
         '
-        Me.btnCancel.Location = New System.Drawing.Point(371, 148)
+        Me.btnCancel.Location = New System.Drawing.Point(393, 172)
         Me.btnCancel.Name = "btnCancel"
         Me.btnCancel.Size = New System.Drawing.Size(75, 23)
         Me.btnCancel.TabIndex = 8
@@ -117,7 +117,7 @@ Partial Class clsLecagy
         '
         Me.AcceptButton = Me.btnOK
         Me.CancelButton = Me.btnCancel
-        Me.ClientSize = New System.Drawing.Size(458, 183)
+        Me.ClientSize = New System.Drawing.Size(480, 207)
         Me.Controls.Add(Me.btnCancel)
         Me.Controls.Add(Me.btnOK)
         Me.Controls.Add(Me.chkAttachments)

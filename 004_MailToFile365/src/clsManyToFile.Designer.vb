@@ -47,25 +47,25 @@ Partial Class clsManyToFile
         'lblOutlookFolder
         '
         Me.lblOutlookFolder.AutoSize = True
-        Me.lblOutlookFolder.Location = New System.Drawing.Point(12, 15)
+        Me.lblOutlookFolder.Location = New System.Drawing.Point(12, 12)
         Me.lblOutlookFolder.Name = "lblOutlookFolder"
         Me.lblOutlookFolder.TabIndex = 0
         Me.lblOutlookFolder.Text = "Outlook folder:"
         '
         'txtOutlookFolder
         '
-        Me.txtOutlookFolder.Location = New System.Drawing.Point(130, 12)
+        Me.txtOutlookFolder.Location = New System.Drawing.Point(12, 31)
         Me.txtOutlookFolder.Name = "txtOutlookFolder"
         Me.txtOutlookFolder.ReadOnly = True
-        Me.txtOutlookFolder.Size = New System.Drawing.Size(220, 20)
+        Me.txtOutlookFolder.Size = New System.Drawing.Size(340, 20)
         Me.txtOutlookFolder.TabIndex = 1
         Me.txtOutlookFolder.TabStop = False
         '
         'btnOutlookFolder
         '
-        Me.btnOutlookFolder.Location = New System.Drawing.Point(356, 10)
+        Me.btnOutlookFolder.Location = New System.Drawing.Point(358, 29)
         Me.btnOutlookFolder.Name = "btnOutlookFolder"
-        Me.btnOutlookFolder.Size = New System.Drawing.Size(90, 23)
+        Me.btnOutlookFolder.Size = New System.Drawing.Size(110, 23)
         Me.btnOutlookFolder.TabIndex = 2
         Me.btnOutlookFolder.Text = "Choose..."
         Me.btnOutlookFolder.UseVisualStyleBackColor = True
@@ -73,7 +73,7 @@ Partial Class clsManyToFile
         'chkSubfolders
         '
         Me.chkSubfolders.AutoSize = True
-        Me.chkSubfolders.Location = New System.Drawing.Point(130, 40)
+        Me.chkSubfolders.Location = New System.Drawing.Point(12, 58)
         Me.chkSubfolders.Name = "chkSubfolders"
         Me.chkSubfolders.TabIndex = 3
         Me.chkSubfolders.Text = "Include subfolders"
@@ -82,23 +82,23 @@ Partial Class clsManyToFile
         'lblWindowsFolder
         '
         Me.lblWindowsFolder.AutoSize = True
-        Me.lblWindowsFolder.Location = New System.Drawing.Point(12, 73)
+        Me.lblWindowsFolder.Location = New System.Drawing.Point(12, 92)
         Me.lblWindowsFolder.Name = "lblWindowsFolder"
         Me.lblWindowsFolder.TabIndex = 4
         Me.lblWindowsFolder.Text = "Windows folder:"
         '
         'txtWindowsFolder
         '
-        Me.txtWindowsFolder.Location = New System.Drawing.Point(130, 70)
+        Me.txtWindowsFolder.Location = New System.Drawing.Point(12, 111)
         Me.txtWindowsFolder.Name = "txtWindowsFolder"
-        Me.txtWindowsFolder.Size = New System.Drawing.Size(220, 20)
+        Me.txtWindowsFolder.Size = New System.Drawing.Size(340, 20)
         Me.txtWindowsFolder.TabIndex = 5
         '
         'btnBrowse
         '
-        Me.btnBrowse.Location = New System.Drawing.Point(356, 68)
+        Me.btnBrowse.Location = New System.Drawing.Point(358, 109)
         Me.btnBrowse.Name = "btnBrowse"
-        Me.btnBrowse.Size = New System.Drawing.Size(90, 23)
+        Me.btnBrowse.Size = New System.Drawing.Size(110, 23)
         Me.btnBrowse.TabIndex = 6
         Me.btnBrowse.Text = "Browse..."
         Me.btnBrowse.UseVisualStyleBackColor = True
@@ -106,7 +106,7 @@ Partial Class clsManyToFile
         'chkAttachments
         '
         Me.chkAttachments.AutoSize = True
-        Me.chkAttachments.Location = New System.Drawing.Point(130, 98)
+        Me.chkAttachments.Location = New System.Drawing.Point(12, 138)
         Me.chkAttachments.Name = "chkAttachments"
         Me.chkAttachments.TabIndex = 7
         Me.chkAttachments.Text = "Save attachments"
@@ -115,7 +115,7 @@ Partial Class clsManyToFile
         'chkPeriod
         '
         Me.chkPeriod.AutoSize = True
-        Me.chkPeriod.Location = New System.Drawing.Point(12, 131)
+        Me.chkPeriod.Location = New System.Drawing.Point(12, 172)
         Me.chkPeriod.Name = "chkPeriod"
         Me.chkPeriod.TabIndex = 8
         Me.chkPeriod.Text = "Period"
@@ -124,7 +124,7 @@ Partial Class clsManyToFile
         'lblPeriodFrom
         '
         Me.lblPeriodFrom.AutoSize = True
-        Me.lblPeriodFrom.Location = New System.Drawing.Point(130, 132)
+        Me.lblPeriodFrom.Location = New System.Drawing.Point(30, 200)
         Me.lblPeriodFrom.Name = "lblPeriodFrom"
         Me.lblPeriodFrom.TabIndex = 9
         Me.lblPeriodFrom.Text = "From"
@@ -132,15 +132,15 @@ Partial Class clsManyToFile
         'dtpPeriodFrom
         '
         Me.dtpPeriodFrom.Format = System.Windows.Forms.DateTimePickerFormat.Short
-        Me.dtpPeriodFrom.Location = New System.Drawing.Point(170, 128)
+        Me.dtpPeriodFrom.Location = New System.Drawing.Point(80, 196)
         Me.dtpPeriodFrom.Name = "dtpPeriodFrom"
-        Me.dtpPeriodFrom.Size = New System.Drawing.Size(100, 20)
+        Me.dtpPeriodFrom.Size = New System.Drawing.Size(110, 20)
         Me.dtpPeriodFrom.TabIndex = 10
         '
         'lblPeriodTill
         '
         Me.lblPeriodTill.AutoSize = True
-        Me.lblPeriodTill.Location = New System.Drawing.Point(300, 132)
+        Me.lblPeriodTill.Location = New System.Drawing.Point(210, 200)
         Me.lblPeriodTill.Name = "lblPeriodTill"
         Me.lblPeriodTill.TabIndex = 11
         Me.lblPeriodTill.Text = "Till"
@@ -148,15 +148,15 @@ Partial Class clsManyToFile
         'dtpPeriodTill
         '
         Me.dtpPeriodTill.Format = System.Windows.Forms.DateTimePickerFormat.Short
-        Me.dtpPeriodTill.Location = New System.Drawing.Point(346, 128)
+        Me.dtpPeriodTill.Location = New System.Drawing.Point(250, 196)
         Me.dtpPeriodTill.Name = "dtpPeriodTill"
-        Me.dtpPeriodTill.Size = New System.Drawing.Size(100, 20)
+        Me.dtpPeriodTill.Size = New System.Drawing.Size(110, 20)
         Me.dtpPeriodTill.TabIndex = 12
         '
         'chkRange
         '
         Me.chkRange.AutoSize = True
-        Me.chkRange.Location = New System.Drawing.Point(12, 161)
+        Me.chkRange.Location = New System.Drawing.Point(12, 228)
         Me.chkRange.Name = "chkRange"
         Me.chkRange.TabIndex = 13
         Me.chkRange.Text = "Range"
@@ -165,36 +165,36 @@ Partial Class clsManyToFile
         'lblRangeFrom
         '
         Me.lblRangeFrom.AutoSize = True
-        Me.lblRangeFrom.Location = New System.Drawing.Point(130, 162)
+        Me.lblRangeFrom.Location = New System.Drawing.Point(30, 256)
         Me.lblRangeFrom.Name = "lblRangeFrom"
         Me.lblRangeFrom.TabIndex = 14
         Me.lblRangeFrom.Text = "From"
         '
         'txtRangeFrom
         '
-        Me.txtRangeFrom.Location = New System.Drawing.Point(170, 158)
+        Me.txtRangeFrom.Location = New System.Drawing.Point(80, 252)
         Me.txtRangeFrom.Name = "txtRangeFrom"
-        Me.txtRangeFrom.Size = New System.Drawing.Size(100, 20)
+        Me.txtRangeFrom.Size = New System.Drawing.Size(110, 20)
         Me.txtRangeFrom.TabIndex = 15
         '
         'lblRangeTill
         '
         Me.lblRangeTill.AutoSize = True
-        Me.lblRangeTill.Location = New System.Drawing.Point(300, 162)
+        Me.lblRangeTill.Location = New System.Drawing.Point(210, 256)
         Me.lblRangeTill.Name = "lblRangeTill"
         Me.lblRangeTill.TabIndex = 16
         Me.lblRangeTill.Text = "Till"
         '
         'txtRangeTill
         '
-        Me.txtRangeTill.Location = New System.Drawing.Point(346, 158)
+        Me.txtRangeTill.Location = New System.Drawing.Point(250, 252)
         Me.txtRangeTill.Name = "txtRangeTill"
-        Me.txtRangeTill.Size = New System.Drawing.Size(100, 20)
+        Me.txtRangeTill.Size = New System.Drawing.Size(110, 20)
         Me.txtRangeTill.TabIndex = 17
         '
         'btnOK
         '
-        Me.btnOK.Location = New System.Drawing.Point(290, 198)
+        Me.btnOK.Location = New System.Drawing.Point(312, 292)
         Me.btnOK.Name = "btnOK"
         Me.btnOK.Size = New System.Drawing.Size(75, 23)
         Me.btnOK.TabIndex = 18
@@ -203,7 +203,7 @@ Partial Class clsManyToFile
         '
         'btnCancel
         '
-        Me.btnCancel.Location = New System.Drawing.Point(371, 198)
+        Me.btnCancel.Location = New System.Drawing.Point(393, 292)
         Me.btnCancel.Name = "btnCancel"
         Me.btnCancel.Size = New System.Drawing.Size(75, 23)
         Me.btnCancel.TabIndex = 19
@@ -214,7 +214,7 @@ Partial Class clsManyToFile
         '
         Me.AcceptButton = Me.btnOK
         Me.CancelButton = Me.btnCancel
-        Me.ClientSize = New System.Drawing.Size(458, 233)
+        Me.ClientSize = New System.Drawing.Size(480, 327)
         Me.Controls.Add(Me.btnCancel)
         Me.Controls.Add(Me.btnOK)
         Me.Controls.Add(Me.txtRangeTill)
