@@ -806,7 +806,7 @@ Module AddInCode
                 Else
                     NewSearchFolder = Left(SearchPath, l - 1)
                 End If
-                BasisFolder = FolderManipulation.allocFolder(NewSearchFolder, BasisFolder)
+                BasisFolder = FolderManipulation.allocFolder(NewSearchFolder, BasisFolder, False)
             End While
             Return BasisFolder
         Catch exGOF As System.Exception
@@ -1163,7 +1163,7 @@ Err_CompareReceivers:
             ' writer starts from an empty file.
             Dim filenm As String = "C:\temp\ListConvInbox.txt"
             For Each mystuff As Outlook.MailItem In OLFolder.Items
-                outstr &= mystuff.ConversationID & ";" & mystuff.ConversationIndex & ";" & mystuff.ConversationTopic & ";" & mystuff.Sender.Name & ";" & mystuff.MySubject & ";" & mystuff.ReceivedTime.ToString & vbCrLf
+                outstr &= mystuff.ConversationID & ";" & mystuff.ConversationIndex & ";" & mystuff.ConversationTopic & ";" & mystuff.Sender.Name & ";" & mystuff.Subject & ";" & mystuff.ReceivedTime.ToString & vbCrLf
             Next
             If System.IO.File.Exists(filenm) Then
                 System.IO.File.Delete(filenm)

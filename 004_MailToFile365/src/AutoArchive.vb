@@ -100,15 +100,15 @@ Module AutoArchive
             ' plus 100 zeros is 102 characters and covers RuleNr 0 to 99. Only the day of month is
             ' compared, not the month.
             If strExecutedRule.Length >= 2 Then
-                If Day(Now()).ToString("00") = strExecutedRule.Substring(0, 2) Then
+                If DateAndTime.Day(Now()).ToString("00") = strExecutedRule.Substring(0, 2) Then
                     'OK - same day
                 Else
                     'New day - clear registry
-                    strExecutedRule = Day(Now()).ToString("00") & "".PadRight(100, "0")
+                    strExecutedRule = DateAndTime.Day(Now()).ToString("00") & "".PadRight(100, "0")
                     SetM2FRegValue(M2FRegType.MailToFile_SETTINGS, "AA_Executed", strExecutedRule, Microsoft.Win32.RegistryValueKind.String)
                 End If
             Else
-                strExecutedRule = Day(Now()).ToString("00") & "".PadRight(100, "0")
+                strExecutedRule = DateAndTime.Day(Now()).ToString("00") & "".PadRight(100, "0")
                 SetM2FRegValue(M2FRegType.MailToFile_SETTINGS, "AA_Executed", strExecutedRule, Microsoft.Win32.RegistryValueKind.String)
             End If
 
@@ -340,7 +340,7 @@ Module AutoArchive
     ''' Check if this mail must be saved (based on rule)
     ''' </summary>
     ''' <returns>True=save, False=do not save</returns>
-    Friend Function SaveThisMail(ByVal EMail As MailToFile.M2F_Mail, _
+    Friend Function SaveThisMail(ByVal EMail As M2F_Mail, _
                                  ByVal InSubject As String, _
                                  ByVal InRecipients As String, _
                                  ByVal InSender As String, _

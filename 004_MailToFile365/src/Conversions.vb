@@ -41,7 +41,7 @@ Friend Module Conversions
     End Function
 
 
-    Friend Function M2FDateFormat(ByVal d As Date, Optional ByVal DayFirst As Boolean = False) As String
+    <Runtime.CompilerServices.Extension()> Friend Function M2FDateFormat(ByVal d As Date, Optional ByVal DayFirst As Boolean = False) As String
 
         Try
             If DayFirst Then
@@ -327,7 +327,7 @@ Friend Module Conversions
             DetailsInfo(12) = EMail.MySender
             DetailsInfo(13) = JoinList(EMail.MyRecipients(False), "@*&%")
             DetailsInfo(14) = EMail.FileRef
-            DetailsInfo(15) = (EMail.Status = M2F_Mail.M2F_MailStatus.Outgoing).ToString
+            DetailsInfo(15) = (EMail.MailStatus = M2F_Mail.M2F_MailStatus.Outgoing).ToString
             DetailsInfo(16) = EMail.FolderID
             DetailsInfo(17) = EMail.MailStoreID
             ' Position 18 is always written as False. Str2SaveInformation reads it back as

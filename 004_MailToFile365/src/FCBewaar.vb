@@ -132,13 +132,13 @@ Friend Module FCBewaar
 
     Private Function Status2String(ByRef EMail As M2F_Mail) As String
         Dim Msg As String
-        If (EMail._IsMyItemSent = M2F_Mail.M2F_MailStatus.Outgoing) Then
+        If (EMail.MailStatus = M2F_Mail.M2F_MailStatus.Outgoing) Then
             Msg = "Outgoing"
-        ElseIf (EMail._IsMyItemSent = M2F_Mail.M2F_MailStatus.Incoming) Then
+        ElseIf (EMail.MailStatus = M2F_Mail.M2F_MailStatus.Incoming) Then
             Msg = "Incoming"
-        ElseIf (EMail._IsMyItemSent = M2F_Mail.M2F_MailStatus.Internal) Then
+        ElseIf (EMail.MailStatus = M2F_Mail.M2F_MailStatus.Internal) Then
             Msg = "Internal"
-        ElseIf (EMail._IsMyItemSent = M2F_Mail.M2F_MailStatus.Unknown) Then
+        ElseIf (EMail.MailStatus = M2F_Mail.M2F_MailStatus.Unknown) Then
             Msg = "Unknown"
         Else
             ' Used for any status value outside the four known ones.

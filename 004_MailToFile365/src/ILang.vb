@@ -38,7 +38,7 @@ Public Class ILang
     End Property
 
     Public ReadOnly Property ResString(
-        ByVal Nr As Short, ByVal ResType As ResStringType, Optional ByVal Tokens As Object = Nothing) As String
+        ByVal Nr As Short, Optional ByVal ResType As ResStringType = ResStringType.RSCaptions, Optional ByVal Tokens As Object = Nothing) As String
         Get
             Return LanguageController.GetResString(m_CurrentLanguage, Nr, ResType, Tokens)
         End Get

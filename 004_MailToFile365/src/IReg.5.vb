@@ -349,14 +349,14 @@ Partial Public Class IReg
     Public Property RootKlPr As String
         Get
             If Not ValueIsKnownRootKlPr Then
-                ' The INI file and the user setting are both read under KlantProspectIDString, the
+                ' The INI file and the user setting are both read under RootKlPrIDString, the
                 ' same key the setter writes.
-                Dim ReeelValueDefault As String = INIRegistryLib.GetINIFileValue(M2FLib.GetDir(System.AppDomain.CurrentDomain.BaseDirectory) & "mailtofile.ini", "SETTINGS", KlantProspectIDString, "")
+                Dim ReeelValueDefault As String = INIRegistryLib.GetINIFileValue(M2FLib.GetDir(System.AppDomain.CurrentDomain.BaseDirectory) & "mailtofile.ini", "SETTINGS", RootKlPrIDString, "")
                 If ReeelValueDefault = "" Then
                     'Omdat M2F gedeployed is heeft het efeectief geen schrijftoegang onder C:\Program Files (x86)
                     ReeelValueDefault = RootKlPrValueDefault
                 End If
-                ClassVarRootKlPr = GetOverridingUserSetting(StrRegAppName, StrRegSection, KlantProspectIDString, ReeelValueDefault)
+                ClassVarRootKlPr = GetOverridingUserSetting(StrRegAppName, StrRegSection, RootKlPrIDString, ReeelValueDefault)
                 ' Unlike RootCorr and RootFldr, an empty result is cached here too, so it is not
                 ' looked up again.
                 ValueIsKnownRootKlPr = True
@@ -364,7 +364,7 @@ Partial Public Class IReg
             RootKlPr = ClassVarRootKlPr
         End Get
         Set(Value As String)
-            UpdateSetting(KlantProspectIDString, RootKlPrValueDefault, Value)
+            UpdateSetting(RootKlPrIDString, RootKlPrValueDefault, Value)
             ClassVarRootKlPr = Value
             ValueIsKnownRootKlPr = True
         End Set

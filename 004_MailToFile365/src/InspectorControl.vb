@@ -280,7 +280,7 @@ Module InspectorControl
                         Flow &= "t"
                         LogLog("EntryID is empty, so parent is set to nothing")
                         returnvalue = Nothing
-                    ElseIf returnvalue.M2F_ObjectType = IInsp.ObjectTypes.ObjectTypeUnknown Then
+                    ElseIf returnvalue.M2F_ObjectType = M2F_Mail.ObjectType.Unknown Then
                         Flow &= "u"
                         LogLog("Object Type is Unknown, so parent is set to nothing")
                         returnvalue = Nothing

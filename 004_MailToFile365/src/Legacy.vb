@@ -1353,7 +1353,7 @@ Module Legacy
                 If m_LogFileName = "" Then
                     ' The name is fixed once per run. Day and month are unpadded; hours, minutes
                     ' and seconds take two digits each.
-                    m_LogFileName = UserM2FPath(False, True, "") & "MailToFile_Legacy " & CStr(Day(Now)) & "-" & CStr(Month(Now)) & " " & Hour(Now).ToString(New String("0"c, 2)) & "-" & Minute(Now).ToString(New String("0"c, 2)) & "-" & Second(Now).ToString(New String("0"c, 2)) & ".log"
+                    m_LogFileName = UserM2FPath(False, True, "") & "MailToFile_Legacy " & CStr(DateAndTime.Day(Now)) & "-" & CStr(Month(Now)) & " " & Hour(Now).ToString(New String("0"c, 2)) & "-" & Minute(Now).ToString(New String("0"c, 2)) & "-" & Second(Now).ToString(New String("0"c, 2)) & ".log"
                 End If
                 ' The file is opened in append mode, so a name reused within the same second adds
                 ' to the existing file.

@@ -253,7 +253,7 @@ Module M2FLib
             Dim FolderDate As DateTime = GetFolderDate(Foldername)
             ' Gives a 14-digit yyyyMMddHHmmss string, which sorts chronologically as plain text.
             Return (Year(FolderDate)).ToString(New String("0", 4)) & Month(FolderDate).ToString(New String("0", 2)) &
-                Day(FolderDate).ToString(New String("0", 2)) & Hour(FolderDate).ToString(New String("0", 2)) &
+                DateAndTime.Day(FolderDate).ToString(New String("0", 2)) & Hour(FolderDate).ToString(New String("0", 2)) &
                 Minute(FolderDate).ToString(New String("0", 2)) & Second(FolderDate).ToString(New String("0", 2))
         Catch ex As Exception
             Logger.ErrorR("GetFolderDateGeneral: " & ex.Message, ex.HResult)

@@ -33,9 +33,9 @@ Module M2FMetaCollect
             ' handled the same way further on.
             Dim ParentMovedOrDeleted As Boolean = IIf(m2fParent IsNot Nothing, MovedOrDeleted(m2fParent), True)
 
-            Meta.ItemSending = (ItemSendingStatus <> SendStatus.is_no_mailitem)
+            Meta.ItemSending = (ItemSendingStatus <> SendStatus.AlreadySent)
             If m2f IsNot Nothing Then
-                m2f.ItemSending = (ItemSendingStatus <> SendStatus.is_no_mailitem)
+                m2f.ItemSending = (ItemSendingStatus <> SendStatus.AlreadySent)
             End If
 
             With Meta.FCInput
@@ -490,7 +490,7 @@ Module M2FMetaCollect
                 Return True
             ElseIf SomeMail.ParentMAPIFolder Is Nothing Then
                 Return True
-            ElseIf SomeMail.ParentMAPIFolder Is GetMAPIDefaultFolder(Interop.Outlook.OlDefaultFolders.olFolderDeletedItems, "", True) Then
+            ElseIf SomeMail.ParentMAPIFolder Is GetMAPIDefaultFolder(Outlook.OlDefaultFolders.olFolderDeletedItems, "", True) Then
                 Return True
             Else
                 Return False

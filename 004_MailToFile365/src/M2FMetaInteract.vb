@@ -104,7 +104,7 @@ Module M2FMetaInteract
                 ' DefaultButton2 makes No the default, so pressing Enter returns True and
                 ' stops the save.
                 Return (MsgBox(LanReg.LAN().ResString(204, ILang.ResStringType.RSMsgBoxes,
-                                      DateFormat, vbNewLine) &
+                                      New String() {DateFormat, vbNewLine}) &
                                       vbNewLine & vbNewLine &
                                       LanReg.LAN().ResString(203, ILang.ResStringType.RSMsgBoxes, Nothing) _
                                       , MsgBoxStyle.DefaultButton2 + MsgBoxStyle.YesNo + MsgBoxStyle.Question,

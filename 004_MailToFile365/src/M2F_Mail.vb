@@ -591,7 +591,7 @@ Public Class M2F_Mail
             m_TitleDeleteMinLen = value
         End Set
     End Property
-    Friend ReadOnly Property MailStatus(Optional ByVal Redetermine As Boolean = False) As M2F_MailStatus 'Verwerken
+    Default Friend ReadOnly Property MailStatus(Optional ByVal Redetermine As Boolean = False) As M2F_MailStatus 'Verwerken
         Get
             Try
                 ' The status is cached. Any value other than Unknown, including one set through
@@ -2375,7 +2375,7 @@ Public Class M2F_Mail
                     ' The save type is read from the registry once per instance. A value of -1
                     ' means it has not been loaded. A non-numeric registry value makes CInt throw,
                     ' which ends SaveAs through the outer Catch without saving.
-                    Dim LoadIt = M2FRoutines.INIRegistryLib.GetM2FRegINIValue(M2FRoutines.INIRegistryLib.M2FRegType.[MailToFile_SETTINGS], "SaveAsType", "")
+                    Dim LoadIt = INIRegistryLib.GetM2FRegINIValue(INIRegistryLib.M2FRegType.[MailToFile_SETTINGS], "SaveAsType", "")
                     If LoadIt <> "" Then
                         cz &= "d"
                         m_SaveAsType = CInt(LoadIt)
@@ -2426,7 +2426,7 @@ Public Class M2F_Mail
                 End If
                 If System.IO.File.Exists(FullName) Then
                     cz &= "q"
-                    LogError("File not removed (" & FullName & ")", eError:=-8383)
+                    LogError("File not removed (" & FullName & ")", ErrNr:=-8383)
                 Else
                     If m_RDOMail IsNot Nothing Then
                         cz &= "r"

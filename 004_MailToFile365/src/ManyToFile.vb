@@ -464,7 +464,7 @@ L0:
             End If
             If m_ErrorLogManyToF Is Nothing And Not Melding = "" Then
                 If m_ErrorLogFile = "" Then
-                    m_ErrorLogFile = UserM2FPath(False, True) & LogVerzameling & " " & Day(Now).ToString & "-" & Month(Now).ToString & " " & Hour(Now).ToString(New String("0"c, 2)) & "-" & Minute(Now).ToString(New String("0"c, 2)) & "-" & Second(Now).ToString(New String("0"c, 2)) & ".log"
+                    m_ErrorLogFile = UserM2FPath(False, True) & LogVerzameling & " " & DateAndTime.Day(Now).ToString & "-" & Month(Now).ToString & " " & Hour(Now).ToString(New String("0"c, 2)) & "-" & Minute(Now).ToString(New String("0"c, 2)) & "-" & Second(Now).ToString(New String("0"c, 2)) & ".log"
                 End If
                 m_ErrorLogManyToF = My.Computer.FileSystem.OpenTextFileWriter(m_ErrorLogFile, True)
             End If

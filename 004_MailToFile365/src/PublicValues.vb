@@ -1121,10 +1121,10 @@ Module PublicValues
     ''' <param name="Pause">The number of seconds that have to pass first. "Pause" should be a Single expression. Fractions of seconds are possible.</param>
     Public Sub Wait(ByRef Pause As Single)
         Dim Start As Single
-        Start = Timer
+        Start = DateAndTime.Timer
         ' DoEvents keeps the interface responsive, so other event handlers can run while this loop
         ' waits. Timer counts seconds, and fractions are allowed.
-        Do While Timer < (Start + Pause)
+        Do While DateAndTime.Timer < (Start + Pause)
             System.Windows.Forms.Application.DoEvents()
         Loop
     End Sub
@@ -1344,7 +1344,7 @@ ErrorHandler:
         End Try
     End Sub
 
-    Public Sub LogMethodTrace(ByVal ProcName As String, ByVal Start As Boolean)
+    Public Sub LogMethodTrace(ByVal ProcName As String, Optional ByVal Start As Boolean = True)
         Try
             If Logger Is Nothing Then Exit Sub
             If SkipLog Then Exit Sub

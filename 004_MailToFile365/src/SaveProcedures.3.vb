@@ -55,7 +55,7 @@ Partial Module SaveProcedures
 				End If
 				' And binds tighter than Or, so the quotes are removed only when the same quote
 				' char opens and closes the value. For example, "'_'" becomes "_".
-				If Left$(Sender, 1) = Chr$(39) And Right$(Sender, 1) = Chr$(39) Or Left$(Sender, 1) = Chr(34) And Right$(Sender, 1) = Chr(34) Then
+				If Left$(Sender, 1) = Chr(39) And Right$(Sender, 1) = Chr(39) Or Left$(Sender, 1) = Chr(34) And Right$(Sender, 1) = Chr(34) Then
 					Sender = Sender.Substring(1, Sender.Length - 2)
 				End If
 				' fixed 6.10.0: until here....
@@ -63,7 +63,7 @@ Partial Module SaveProcedures
 					' Like "" matches only the empty string, and in that case a single space takes
 					' the place of the sender.
 					If Sender Like "" Then
-						fn = .FileName.DateTimePart & Chr$(32) & .FileName.MsgSubjectPart & .FileName.SndRecPart & .FileName.Extra
+						fn = .FileName.DateTimePart & Chr(32) & .FileName.MsgSubjectPart & .FileName.SndRecPart & .FileName.Extra
 					Else
 						' changed Version 4.3.10
 						fn = .FileName.DateTimePart & Sender & .FileName.MsgSubjectPart & .FileName.SndRecPart & .FileName.Extra
@@ -83,7 +83,7 @@ Partial Module SaveProcedures
 				End If
 				If .FileName.Prefix <> "" Then
 					If Sender = "" Then
-						fn = .FileName.Prefix & Chr$(32) & fn
+						fn = .FileName.Prefix & Chr(32) & fn
 					Else
 						' The sender value also separates the prefix from the rest, so with
 						' DateFirst it can appear twice.

@@ -364,7 +364,7 @@ Partial Friend Module SaveProcedures
             ' remove path
             If InStrRev(OrigName, "\") > 0 Then
                 ' Only the part after the last "\" is kept.
-                FullName = RemoveFromWhereRev(OrigName, "\", False)
+                FullName = GetFromWhereRev(OrigName, "\", False)
             Else
                 FullName = OrigName
             End If
@@ -488,7 +488,7 @@ Partial Friend Module SaveProcedures
 
         ' remove path
         If InStrRev(FullName, "\") > 0 Then
-            Filenaam = RemoveFromWhereRev(FullName, "\", False)
+            Filenaam = GetFromWhereRev(FullName, "\", False)
         Else
             Filenaam = FullName
         End If

@@ -432,7 +432,7 @@ Partial Module SaveProcedures
     Private Function IsEmptySaveIOArray(ByRef SaveAsArray() As M2F_Attachment.AttachmentSaveIO) As Boolean
         On Error GoTo err_
 
-        If SaveAsArray(LBound(SaveAsArray)) Is Nothing Then
+        If IsNothing(SaveAsArray(LBound(SaveAsArray))) Then
             Return False
 
         End If

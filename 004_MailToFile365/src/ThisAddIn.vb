@@ -17,9 +17,9 @@ Public NotInheritable Class ThisAddIn
     Private WithEvents OLInspectors As Outlook.Inspectors
     Private WithEvents OLMailToArchiveItems As Outlook.Items
 
-    Private OLActiveIExplorers As New List(Of MailToFile365.IExplorer)
-    Private OLActiveIInspectors As New List(Of MailToFile365.IInsp)
-    Private OLMailTempFolder As Outlook.MAPIFolder
+    Friend OLActiveIExplorers As New List(Of MailToFile365.IExplorer)
+    Friend OLActiveIInspectors As New List(Of MailToFile365.IInsp)
+    Friend OLMailTempFolder As Outlook.MAPIFolder
 
     Private Sub ThisAddIn_Startup() Handles Me.Startup
         Try
