@@ -28,7 +28,7 @@ Partial Module DatabaseController
                 SetErrorStatus()
                 Return Nothing
             End If
-            Dim Outgoing As Boolean = (EMail(False) = M2F_Mail.M2F_MailStatus.Outgoing)
+            Dim Outgoing As Boolean = (EMail.MailStatus(False) = M2F_Mail.M2F_MailStatus.Outgoing)
             With MyRec
                 .AddNew()
                 pFlow &= "c"
@@ -61,8 +61,9 @@ Partial Module DatabaseController
                 .Fields("SoortDocument").Value = "Email"
                 pFlow &= "e"
                 .Update()
-                ' After Update the new record is the last modified one; its number is the reference.
-                .Bookmark = .LastModified
+                ' The new record, numbered by the database (AutoNumber), is the table's last one;
+                ' its number is the reference.
+                .MoveLast()
                 Dim ID As String = CStr(.Fields(REG.DBIDColumn).Value)
                 pFlow &= "f"
                 LogValue("New DB record", ID)

@@ -84,7 +84,7 @@ Module DatabaseController
                     ' The internal party always goes to InternVan_Aan and the external party to
                     ' Geadresseerde. For outgoing mail these are the sender and the To line, and
                     ' for incoming mail the To line and the sender.
-                    If EMail(False) = M2F_Mail.M2F_MailStatus.Outgoing Then
+                    If EMail.MailStatus(False) = M2F_Mail.M2F_MailStatus.Outgoing Then
                         pFlow &= "i"
                         .Fields("PostInUit").Value = "u"
                         ' Each text value is cut to the field's Size so an over-long value cannot

@@ -87,7 +87,7 @@ Friend Module ExternalDataModule
                     .MySender = zMail.MySender
                     .MyRecipients(False) = zMail.MyRecipients(False)
                     .FileRef = zMail.FileRef
-                    .SetMailStatus = zMail(False)
+                    .SetMailStatus = zMail.MailStatus(False)
                     .FolderID = zMail.FolderID
                     .MailStoreID = zMail.MailStoreID
                     .ProjectDir = zMail.ProjectDir

@@ -389,7 +389,7 @@ Module M2FLib
                     ' Opening with FileShare.None fails while any other handle is open, so every
                     ' failure here, including access denied, counts as in use. A missing file
                     ' counts as not in use.
-                    Using f As New IO.FileStream(sFile, IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.None)
+                    Using f As New System.IO.FileStream(sFile, System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite, System.IO.FileShare.None)
                         bInUse = False
                     End Using
                 Catch

@@ -591,7 +591,7 @@ Public Class M2F_Mail
             m_TitleDeleteMinLen = value
         End Set
     End Property
-    Default Friend ReadOnly Property MailStatus(Optional ByVal Redetermine As Boolean = False) As M2F_MailStatus 'Verwerken
+    Friend ReadOnly Property MailStatus(Optional ByVal Redetermine As Boolean = False) As M2F_MailStatus 'Verwerken
         Get
             Try
                 ' The status is cached. Any value other than Unknown, including one set through

@@ -48,7 +48,7 @@ Partial Module SaveProcedures
 			' fixed 6.10.0: continued...
 			Dim Sender As String
 			With MyMail
-				If .Item(False) = M2F_Mail.M2F_MailStatus.Outgoing Then
+				If .MailStatus(False) = M2F_Mail.M2F_MailStatus.Outgoing Then
 					Sender = INIRegistryLib.GetM2FRegINIValue(INIRegistryLib.M2FRegType.MailToFile_USER_SETTINGS, LanReg.REG().PrefixOutBeforeSubjectIDString, LanReg.REG().PrefixOutBeforeSubjectValueDefault)
 				Else
 					Sender = INIRegistryLib.GetM2FRegINIValue(INIRegistryLib.M2FRegType.MailToFile_USER_SETTINGS, LanReg.REG().PrefixInBeforeSubjectIDString, LanReg.REG().PrefixInBeforeSubjectValueDefault)

@@ -44,7 +44,7 @@ Partial Friend Module SaveProcedures
             'STEP 1 Build file title and subject
             Dim SignOpen = EMail.Settings.SignOpen
             Dim SignClose = EMail.Settings.SignClose
-            If EMail(False) = M2F_Mail.M2F_MailStatus.Outgoing Then
+            If EMail.MailStatus(False) = M2F_Mail.M2F_MailStatus.Outgoing Then
                 FS = FS & "b"
                 'For mail outbox folder add recipient(s)
                 If PublicValues.pSignTo Like "" Then
@@ -242,7 +242,7 @@ Partial Friend Module SaveProcedures
                 End If
             End If
 
-            If EMail(False) = M2F_Mail.M2F_MailStatus.Outgoing Then
+            If EMail.MailStatus(False) = M2F_Mail.M2F_MailStatus.Outgoing Then
                 FS = FS & "q"
                 SndRecPart = SndRecPrefix & MyJoin(ToSndDoRcv, ",")
             Else
@@ -281,7 +281,7 @@ Partial Friend Module SaveProcedures
                 HelpL = BasicFunctions.Min(Int(MaxLenAll / 3), Len(SndRecPart))
 
                 Dim snd = EMail.MySender
-                SndRecPart = SndRecPrefix & ShrinkIt(snd, ToSndDoRcv, (EMail(False) = M2F_Mail.M2F_MailStatus.Outgoing), HelpL)
+                SndRecPart = SndRecPrefix & ShrinkIt(snd, ToSndDoRcv, (EMail.MailStatus(False) = M2F_Mail.M2F_MailStatus.Outgoing), HelpL)
 
                 SndRecPart = Replace(SndRecPart, ";", ",")
 

@@ -1,0 +1,51 @@
+Imports System.IO
+Imports Microsoft.Win32
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+' The add-in keeps its settings in the registry (HKCU\Software\MailToFile, ...\FileOpen) and its
+' log and shortcuts in MailToFile_App under My Documents. Each test starts with no settings and a
+' fresh REG, and ends the same way; an empty MailToFile_App folder that the tests made goes at the end.
+Public MustInherit Class AddInState
+    Implements IDisposable
+
+    ' My Documents; the add-in adds its parts with backslashes (MONO_IOMAP maps them).
+    Protected Shared ReadOnly MyDocuments As String = WatchAppFolder()
+
+    Private Shared Function WatchAppFolder() As String
+        Dim Docs As String = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
+        Dim AppFolder As String = Path.Combine(Docs, "MailToFile_App")
+        If Not Directory.Exists(AppFolder) Then
+            AddHandler AppDomain.CurrentDomain.ProcessExit,
+                Sub()
+                    Try
+                        Directory.Delete(AppFolder)
+                    Catch ex As IOException
+                    End Try
+                End Sub
+        End If
+        Return Docs
+    End Function
+
+    Protected Sub New()
+        ClearSettings()
+    End Sub
+
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
+        ClearSettings()
+    End Sub
+
+    Private Sub ClearSettings()
+        MailToFile365.PublicValues.DestroyLogger()
+        MailToFile365.LanReg.DestroyREG()
+        Registry.CurrentUser.DeleteSubKeyTree("Software\MailToFile", False)
+        Registry.CurrentUser.DeleteSubKeyTree("Software\FileOpen", False)
+    End Sub
+
+    ' A setting as the add-in keeps it (HKCU\Software\MailToFile\SETTINGS).
+    Protected Function StoredSetting(Name As String) As Object
+        Using Key = Registry.CurrentUser.OpenSubKey("Software\MailToFile\SETTINGS")
+            Return If(Key Is Nothing, Nothing, Key.GetValue(Name))
+        End Using
+    End Function
+End Class
