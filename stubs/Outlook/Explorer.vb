@@ -31,6 +31,7 @@ Public Interface Explorer
     Shadows Event Close()
     Event FolderSwitch()
     Event SelectionChange()
+    Event ViewSwitch()
 End Interface
 
 Public Class ExplorerClass
@@ -50,6 +51,18 @@ Public Class ExplorerClass
     Public Event ExplorerClose() Implements Explorer.Close
     Public Event FolderSwitch() Implements Explorer.FolderSwitch
     Public Event SelectionChange() Implements Explorer.SelectionChange
+    Public Event ViewSwitch() Implements Explorer.ViewSwitch
+
+    ' The view of the current folder.
+    Public ReadOnly Property CurrentView As Object
+        Get
+            Return CType(Folder, FolderClass).CurrentView
+        End Get
+    End Property
+
+    Friend Sub OnViewSwitch()
+        RaiseEvent ViewSwitch()
+    End Sub
 
     Public ReadOnly Property Application As Application Implements _Explorer.Application
         Get

@@ -32,6 +32,7 @@ Public Class FolderClass
     Friend ReadOnly SubFolders As New List(Of FolderClass)
     Friend ReadOnly ItemList As New List(Of ItemBase)
     Private ReadOnly Views As New List(Of WeakReference(Of ItemsClass))
+    Private MyView As TableViewClass
 
     ' Loads the folder's subfolders and items from Dir when it exists.
     Friend Sub New(Store As StoreClass, ParentFolder As FolderClass, Name As String, Dir As String)
@@ -135,6 +136,17 @@ Public Class FolderClass
     Public ReadOnly Property UnReadItemCount As Integer Implements MAPIFolder.UnReadItemCount
         Get
             Return ItemList.Where(Function(I) I.UnRead).Count()
+        End Get
+    End Property
+
+    ' The fields the folder defines for its items (see View.vb).
+    Public ReadOnly Property UserDefinedProperties As New UserDefinedPropertiesClass()
+
+    ' The folder's table view, read from its ".view" file when there is one.
+    Public ReadOnly Property CurrentView As TableViewClass
+        Get
+            If MyView Is Nothing Then MyView = New TableViewClass(Me)
+            Return MyView
         End Get
     End Property
 
