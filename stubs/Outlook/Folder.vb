@@ -51,6 +51,7 @@ Public Class FolderClass
                 Trace.WriteLine("Outlook stand-in: cannot read " & File & ": " & ex.Message)
             End Try
         Next
+        LoadUserProperties()
     End Sub
 
     Public ReadOnly Property Application As Application Implements MAPIFolder.Application
@@ -234,16 +235,50 @@ Public Class FolderClass
     Friend Sub Attach(Item As ItemBase)
         Item.ParentFolder = Me
         ItemList.Add(Item)
+        SaveUserProperties()
         ForEachView(Sub(V) V.OnItemAdd(Item))
     End Sub
 
     Friend Sub Detach(Item As ItemBase)
         ItemList.Remove(Item)
+        SaveUserProperties()
         ForEachView(Sub(V) V.OnItemRemove())
     End Sub
 
     Friend Sub Changed(Item As ItemBase)
+        SaveUserProperties()
         ForEachView(Sub(V) V.OnItemChange(Item))
+    End Sub
+
+    ' The user properties of the folder's items, kept in the file ".userprops" beside them
+    ' (a line per property: file name, name, type, value).
+    Private Sub SaveUserProperties()
+        If Dir Is Nothing Then Return
+        Dim Target = Path.Combine(Dir, ".userprops")
+        Dim Lines As New List(Of String)
+        For Each Item In ItemList.Where(Function(I) I.FilePath IsNot Nothing)
+            For Each Prop In CType(Item.UserProperties, UserPropertiesClass).List
+                Lines.Add(String.Join(ControlChars.Tab, Path.GetFileName(Item.FilePath), Uri.EscapeDataString(Prop.Name), CInt(Prop.Type).ToString(), Uri.EscapeDataString(Prop.Text)))
+            Next
+        Next
+        If Lines.Count > 0 Then
+            File.WriteAllLines(Target, Lines)
+        ElseIf File.Exists(Target) Then
+            File.Delete(Target)
+        End If
+    End Sub
+
+    Private Sub LoadUserProperties()
+        Dim Source = Path.Combine(Dir, ".userprops")
+        If Not File.Exists(Source) Then Return
+        For Each Line In File.ReadAllLines(Source)
+            Dim Parts = Line.Split(ControlChars.Tab)
+            If Parts.Length <> 4 Then Continue For
+            Dim Item = ItemList.FirstOrDefault(Function(I) String.Equals(Path.GetFileName(I.FilePath), Parts(0), StringComparison.OrdinalIgnoreCase))
+            If Item Is Nothing Then Continue For
+            Dim Prop = CType(Item.UserProperties.Add(Uri.UnescapeDataString(Parts(1)), CType(CInt(Parts(2)), OlUserPropertyType)), UserPropertyClass)
+            Prop.Text = Uri.UnescapeDataString(Parts(3))
+        Next
     End Sub
 
     Private Sub ForEachView(Action As Action(Of ItemsClass))

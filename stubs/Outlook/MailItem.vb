@@ -106,6 +106,7 @@ Public MustInherit Class ItemBase
     Private MyBody As String = ""
     Private MyHTMLBody As String = ""
     Private MyImportance As OlImportance = OlImportance.olImportanceNormal
+    Private MyUnRead As Boolean
     Private ReadOnly MyRecipients As RecipientsClass
     Private ReadOnly MyAttachments As AttachmentsClass
     Private ReadOnly MyUserProperties As New UserPropertiesClass()
@@ -246,7 +247,17 @@ Public MustInherit Class ItemBase
         End Set
     End Property
 
+    ' Marking an item read or unread raises ItemChange in its folder.
     Public Property UnRead As Boolean Implements ItemCommon.UnRead
+        Get
+            Return MyUnRead
+        End Get
+        Set(value As Boolean)
+            Dim Was = MyUnRead
+            MyUnRead = value
+            If Was <> value AndAlso ParentFolder IsNot Nothing Then ParentFolder.Changed(Me)
+        End Set
+    End Property
 
     Public ReadOnly Property UserProperties As UserProperties Implements ItemCommon.UserProperties
         Get
@@ -500,7 +511,7 @@ Public MustInherit Class ItemBase
         Sent = True
         SentOn = Date.Now
         ReceivedTime = SentOn
-        UnRead = False
+        MyUnRead = False
         Touch()
         Dim Open = CType(App.Inspectors, InspectorsClass).ForItem(Me)
         If Open IsNot Nothing Then CType(Open, _Inspector).Close(OlInspectorClose.olDiscard)

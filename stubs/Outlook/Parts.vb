@@ -355,6 +355,25 @@ Public Class UserPropertyClass
         End Set
     End Property
 
+    ' The value as invariant text, as the store keeps it on disk.
+    Friend Property Text As String
+        Get
+            Select Case Type
+                Case OlUserPropertyType.olNumber : Return CDbl(MyValue).ToString("R", Globalization.CultureInfo.InvariantCulture)
+                Case OlUserPropertyType.olDateTime : Return CDate(MyValue).ToString("o", Globalization.CultureInfo.InvariantCulture)
+                Case Else : Return MyValue.ToString()
+            End Select
+        End Get
+        Set(value As String)
+            Select Case Type
+                Case OlUserPropertyType.olNumber : MyValue = Double.Parse(value, Globalization.CultureInfo.InvariantCulture)
+                Case OlUserPropertyType.olDateTime : MyValue = Date.Parse(value, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.RoundtripKind)
+                Case OlUserPropertyType.olYesNo : MyValue = Boolean.Parse(value)
+                Case Else : MyValue = value
+            End Select
+        End Set
+    End Property
+
     Public Sub Delete() Implements UserProperty.Delete
         Owner.List.Remove(Me)
     End Sub
