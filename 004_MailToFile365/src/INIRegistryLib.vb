@@ -461,19 +461,19 @@ Module INIRegistryLib
 
         Select Case RType
             Case M2FRegType.MailToFile_SETTINGS
-                Return "Software\\MailToFile\\SETTINGS"
+                Return "Software\MailToFile\SETTINGS"
             Case M2FRegType.MailToFile_USER_SETTINGS
-                Return "Software\\MailToFile\\USER_SETTINGS"
+                Return "Software\MailToFile\USER_SETTINGS"
             Case M2FRegType.MailToFile_EMAIL_INFO
-                Return "Software\\MailToFile\\EMAIL_INFO"
+                Return "Software\MailToFile\EMAIL_INFO"
             Case M2FRegType.FileOpen_SETTINGS
-                Return "Software\\FileOpen\\SETTINGS"
+                Return "Software\FileOpen\SETTINGS"
             Case M2FRegType.FileOpen_USER_SETTINGS
-                Return "Software\\FileOpen\\USER_SETTINGS"
+                Return "Software\FileOpen\USER_SETTINGS"
             ' GetLanguage reads this same .DEFAULT path through GetRegistryValue, so the two must
             ' be kept in step.
             Case M2FRegType.UsersMailToFile_SETTINGS
-                Return ".DEFAULT\\Software\\MailToFile\\SETTINGS"
+                Return ".DEFAULT\Software\MailToFile\SETTINGS"
             Case Else
                 Return ""
         End Select

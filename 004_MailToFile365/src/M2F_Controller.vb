@@ -150,10 +150,10 @@ Module M2F_Controller
         Try
 
             pKey = Microsoft.Win32.Registry.CurrentUser.
-                OpenSubKey("Software\\MailToFile\\USER_SETTINGS", Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
+                OpenSubKey("Software\MailToFile\USER_SETTINGS", Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
             If pKey Is Nothing Then
                 pKey = Microsoft.Win32.Registry.CurrentUser.
-                CreateSubKey("Software\\MailToFile\\USER_SETTINGS", Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
+                CreateSubKey("Software\MailToFile\USER_SETTINGS", Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
             End If
 
             If pKey IsNot Nothing Then

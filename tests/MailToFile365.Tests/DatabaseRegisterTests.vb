@@ -1,0 +1,67 @@
+Imports System.IO
+Imports MailToFile365
+Imports Microsoft.Office.Interop.Access.Dao
+Imports Microsoft.Office.Interop.Outlook
+Imports Microsoft.Win32
+
+' The database register (setting GebruikDataBase): a mail's reference is the number of the
+' record DatabaseController.AddDBRecord adds for it.
+Public Class DatabaseRegisterTests
+    Inherits WithOutlook
+
+    Private ReadOnly DBFile As String = Path.Combine(Path.GetTempPath(), "m2f-" & Guid.NewGuid.ToString("N") & ".mdb")
+
+    Public Sub New()
+        Registry.CurrentUser.CreateSubKey("Software\MailToFile\SETTINGS").SetValue("GebruikDataBase", "True")
+        LanReg.REG().DBPath = DBFile
+    End Sub
+
+    Private Sub MakeDatabase()
+        File.WriteAllBytes(DBFile, New Byte() {})
+        Dim Db As Database = New DBEngine().OpenDatabase(DBFile)
+        Db.Execute(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MailToFile.sql")))
+        Db.Close()
+    End Sub
+
+    Private Function Record(Number As Integer) As Recordset
+        Dim Db As Database = New DBEngine().OpenDatabase(DBFile)
+        Return Db.OpenRecordset("SELECT * FROM QryDocGeg WHERE Volgnummer = " & Number)
+    End Function
+
+    <Fact>
+    Public Sub EachMailGetsTheNumberOfItsNewRecordAsReference()
+        MakeDatabase()
+        Dim Received As M2F_Mail.TypPostBoekInfo = FiledMail(OlDefaultFolders.olFolderInbox).Reference(True, "")
+        Dim Sent As M2F_Mail.TypPostBoekInfo = FiledMail(OlDefaultFolders.olFolderSentMail).Reference(True, "")
+
+        Assert.Equal(Now.ToString("yy") & ".", Received.VoorloopRef)
+        Assert.Equal("1", Received.Referentie)
+        Assert.Equal("", Received.AchterRef)
+        Assert.Equal("2", Sent.Referentie)
+
+        With Record(1)
+            Assert.Equal("i", .Fields("PostInUit").Value)
+            Assert.Equal("Offer 12", .Fields("Betreft").Value)
+            Assert.Equal("Email", .Fields("SoortDocument").Value)
+            Assert.Contains("piet@klant.nl", CStr(.Fields("Geadresseerde").Value))
+        End With
+        With Record(2)
+            Assert.Equal("u", .Fields("PostInUit").Value)
+            Assert.Equal("Re: Offer 12", .Fields("Betreft").Value)
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub WithoutTheDatabaseFileThereIsNoReference()
+        Dim Ref As M2F_Mail.TypPostBoekInfo = FiledMail(OlDefaultFolders.olFolderInbox).Reference(True, "")
+        Assert.True(String.IsNullOrEmpty(Ref.Referentie))
+        Assert.True(DatabaseController.IsErrorStatus())
+    End Sub
+
+    Public Overrides Sub Dispose()
+        DatabaseController.CloseDataBase()
+        DatabaseController.ResetDBStatus()
+        If File.Exists(DBFile) Then File.Delete(DBFile)
+        MyBase.Dispose()
+    End Sub
+End Class
