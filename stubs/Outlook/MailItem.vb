@@ -158,6 +158,7 @@ Public MustInherit Class ItemBase
             Return MyBody
         End Get
         Set(value As String)
+            If MyBody = If(value, "") Then Return
             MyBody = If(value, "")
             Touch()
         End Set
@@ -168,6 +169,7 @@ Public MustInherit Class ItemBase
             Return MyHTMLBody
         End Get
         Set(value As String)
+            If MyHTMLBody = If(value, "") Then Return
             MyHTMLBody = If(value, "")
             If MyHTMLBody <> "" Then BodyFormat = OlBodyFormat.olFormatHTML
             Touch()
@@ -203,6 +205,7 @@ Public MustInherit Class ItemBase
             Return MyImportance
         End Get
         Set(value As OlImportance)
+            If MyImportance = value Then Return
             MyImportance = value
             Touch()
         End Set
@@ -241,6 +244,7 @@ Public MustInherit Class ItemBase
             Return MySubject
         End Get
         Set(value As String)
+            If MySubject = If(value, "") Then Return
             MySubject = If(value, "")
             If ConversationTopic = "" OrElse Not Sent Then ConversationTopic = MySubject
             Touch()
@@ -295,6 +299,7 @@ Public MustInherit Class ItemBase
             Return MyRecipients.Line(OlMailRecipientType.olTo)
         End Get
         Set(value As String)
+            If MyRecipients.Line(OlMailRecipientType.olTo) = If(value, "") Then Return
             MyRecipients.SetLine(OlMailRecipientType.olTo, value)
             Touch()
         End Set
@@ -305,6 +310,7 @@ Public MustInherit Class ItemBase
             Return MyRecipients.Line(OlMailRecipientType.olCC)
         End Get
         Set(value As String)
+            If MyRecipients.Line(OlMailRecipientType.olCC) = If(value, "") Then Return
             MyRecipients.SetLine(OlMailRecipientType.olCC, value)
             Touch()
         End Set
@@ -315,6 +321,7 @@ Public MustInherit Class ItemBase
             Return MyRecipients.Line(OlMailRecipientType.olBCC)
         End Get
         Set(value As String)
+            If MyRecipients.Line(OlMailRecipientType.olBCC) = If(value, "") Then Return
             MyRecipients.SetLine(OlMailRecipientType.olBCC, value)
             Touch()
         End Set
