@@ -566,7 +566,12 @@ Public MustInherit Class ItemBase
             End If
             Item.MySubject = If(Msg.Subject, "")
             Item.MyBody = If(Msg.BodyText, "")
-            Item.MyHTMLBody = If(Msg.BodyHtml, "")
+            Try
+                Item.MyHTMLBody = If(Msg.BodyHtml, "")
+            Catch ex As Exception
+                ' An RTF body that does not convert to HTML leaves the plain body only.
+                Item.MyHTMLBody = ""
+            End Try
             Item.BodyFormat = If(Item.MyHTMLBody <> "", OlBodyFormat.olFormatHTML, If(String.IsNullOrEmpty(Msg.BodyRtf), OlBodyFormat.olFormatPlain, OlBodyFormat.olFormatRichText))
             If Msg.Sender IsNot Nothing Then
                 Item.SenderName = If(Msg.Sender.DisplayName, "")
