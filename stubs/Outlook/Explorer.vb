@@ -120,9 +120,10 @@ Public Class ExplorerClass
         Activate()
     End Sub
 
+    ' Close is raised while the explorer is still in Explorers, then it leaves.
     Public Sub Close() Implements _Explorer.Close
-        CType(App.Explorers, ExplorersClass).Remove(Me)
         RaiseEvent ExplorerClose()
+        CType(App.Explorers, ExplorersClass).Remove(Me)
     End Sub
 
     Public Sub AddToSelection(Item As Object) Implements _Explorer.AddToSelection
@@ -309,12 +310,13 @@ Public Class InspectorClass
         If Modal IsNot Nothing AndAlso CBool(Modal) Then Window.ShowDialog() Else Window.Show()
     End Sub
 
+    ' Saves the item with olSave; Close is raised while the inspector is still in Inspectors.
     Public Sub Close(SaveMode As OlInspectorClose) Implements _Inspector.Close
         If Closing Then Return
         Closing = True
         If SaveMode = OlInspectorClose.olSave AndAlso Not Item.Saved Then Item.Save()
-        CType(App.Inspectors, InspectorsClass).Remove(Me)
         RaiseEvent InspectorClose()
+        CType(App.Inspectors, InspectorsClass).Remove(Me)
         If Window IsNot Nothing AndAlso Not Window.IsDisposed Then Window.Close()
     End Sub
 End Class
