@@ -240,13 +240,13 @@ Module INIRegistryLib
     Private Function GetSubKey(ByVal RType As RegType) As String
         Select Case RType
             Case RegType.MailToFile_SETTINGS
-                Return "Software\\MailToFile\\SETTINGS"
+                Return "Software\MailToFile\SETTINGS"
             Case RegType.MailToFile_USER_SETTINGS
-                Return "Software\\MailToFile\\USER_SETTINGS"
+                Return "Software\MailToFile\USER_SETTINGS"
             Case RegType.FileOpen_SETTINGS
-                Return "Software\\FileOpen\\SETTINGS"
+                Return "Software\FileOpen\SETTINGS"
             Case RegType.FileOpen_USER_SETTINGS
-                Return "Software\\FileOpen\\USER_SETTINGS"
+                Return "Software\FileOpen\USER_SETTINGS"
             Case Else
                 Return ""
         End Select

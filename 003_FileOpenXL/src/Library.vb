@@ -117,15 +117,24 @@ Module Library
    Private m_PropReader As DSOFile.OleDocumentProperties = Nothing
 
    Friend Function SetFormProp(ByVal Handle As Integer) As Integer
-      Dim pid As Integer = GetCurrentProcessId()
-      MainScreen.Logger.Value("GetCurrentProcessId()", pid.ToString)
-      ' Tags the window with this process id under "M2F_FO". RemoveFormProp must use the same
-      ' name.
-      Return SetProp(Handle, "M2F_FO", pid)
+      Try
+         Dim pid As Integer = GetCurrentProcessId()
+         MainScreen.Logger.Value("GetCurrentProcessId()", pid.ToString)
+         ' Tags the window with this process id under "M2F_FO". RemoveFormProp must use the same
+         ' name.
+         Return SetProp(Handle, "M2F_FO", pid)
+      Catch ex As Exception
+         MainScreen.Logger.Error_("SetFormProp", ex.Message)
+         Return 0
+      End Try
    End Function
 
    Friend Sub RemoveFormProp(ByVal Handle As Integer)
-      RemoveProp(Handle, "M2F_FO")
+      Try
+         RemoveProp(Handle, "M2F_FO")
+      Catch ex As Exception
+         MainScreen.Logger.Error_("RemoveFormProp", ex.Message)
+      End Try
    End Sub
 
    Public Sub SetFGWindow(ByVal Handle As Integer)
@@ -479,9 +488,15 @@ Module Library
 
       If Dir = "" Then Return ""
 
+      ' Under Mono paths use "/" and the root drive is "/": "Computer\/\home\a", "/\home\a",
+      ' "\home\/a" and "/home/a" all become "\home\a" (MONO_IOMAP reads backslashes).
+      If Dir.StartsWith("Computer\/") Then Dir = Dir.Substring("Computer\".Length)
+      If Dir.Contains("/") AndAlso Dir.Length > 1 Then Dir = Dir.Replace("/\", "/").Replace("\/", "/").Replace("/", "\")
+
       ' Als alleen de schijfletter is ingevuld, dan wordt de root van die schijf teruggegeven.
       If Dir.Length = 1 Then
-         If Dir = "\" Then Return "" Else Return Dir & ":\"
+         ' Under Mono the root drive is "/" itself.
+         If Dir = "\" Then Return "" Else Return If(Dir = "/", Dir, Dir & ":\")
       End If
 
       ' Een kort pad zonder backslash krijgt een backslash achteraan.

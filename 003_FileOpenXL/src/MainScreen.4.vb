@@ -499,6 +499,9 @@ Partial Public Class MainScreen
         End If
         ' For "C:\a\b" this gives GetDir("C:", True), "a", "b". A UNC path starts with two empty
         ' segments, so it yields only the server, share and folder names.
+        ' Under Mono a path such as "/home/a/b" or "\home\a\b" starts with the root drive "/" and
+        ' may use "/" between folders as well: "/", "home", "a", "b".
+        If DirectoryName.StartsWith("/") OrElse (DirectoryName.StartsWith("\") AndAlso Not DirectoryName.StartsWith("\\")) Then DirectoryName = "/\" & DirectoryName.Substring(1).Replace("/", "\")
         Dim Subdirs() As String = DirectoryName.Split("\".ToCharArray())
         If Subdirs.Length > 0 Then
             If Subdirs(0) <> "" Then

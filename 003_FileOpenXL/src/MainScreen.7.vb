@@ -461,7 +461,7 @@ Partial Public Class MainScreen
                 SDirList = Directory.GetDirectories(DirInfo)
             End If
             For Each F In SDirList
-                SubDirNames.Add(F)
+                SubDirNames.Add(GetDir(F, False))
             Next
 
             Return SubDirNames

@@ -9,7 +9,8 @@ Friend Module MsgLib
     ''' logged.
     ''' </summary>
     Friend Function ReadSingleFile(ByVal FullName As String) As MsgFile
-        Dim m As New MsgFile(FullName)
+        ' MsgFile splits the name at "\"; Mono hands out "/" paths, which GetDir turns round.
+        Dim m As New MsgFile(GetDir(FullName, False))
         Dim p As New GetProperties21
         If Not p.ReadProperties(FullName) Then
             MainScreen.Logger.Error_("ReadSingleFile", p.ErrorMessage)
