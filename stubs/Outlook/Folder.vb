@@ -203,18 +203,20 @@ Public Class FolderClass
     End Function
 
     ' A file name in this folder that is not taken yet.
+    ' Wanted is a file name such as "Subject.msg"; characters no file name may hold become "_".
     Friend Function FreeFileName(Wanted As String) As String
-        Dim Name = Path.GetFileNameWithoutExtension(Wanted)
-        For Each Bad In Path.GetInvalidFileNameChars()
+        Dim Ext = Wanted.Substring(Wanted.LastIndexOf("."c) + 1)
+        Dim Name = Wanted.Substring(0, Wanted.Length - Ext.Length - 1)
+        For Each Bad In Path.GetInvalidFileNameChars().Concat("\/:*?""<>|")
             Name = Name.Replace(Bad, "_"c)
         Next
         If Name.Length > 60 Then Name = Name.Substring(0, 60)
         If Name.Trim() = "" Then Name = "Untitled"
-        Dim Result = Path.Combine(Dir, Name & Path.GetExtension(Wanted))
+        Dim Result = Path.Combine(Dir, Name & "." & Ext)
         Dim Nr As Integer = 1
         While File.Exists(Result)
             Nr += 1
-            Result = Path.Combine(Dir, Name & " (" & Nr & ")" & Path.GetExtension(Wanted))
+            Result = Path.Combine(Dir, Name & " (" & Nr & ")." & Ext)
         End While
         Return Result
     End Function
