@@ -441,6 +441,8 @@ Partial Public Class MainScreen
     Private Function GetUserMappedFileName(UnmappedFileName As String) As String
         Dim fi As FileInfo
         Try
+            ' A network path (\\server\share\...) is given the drive letter it is mapped to.
+            If _RemapNetwork AndAlso UnmappedFileName.StartsWith("\\") Then Return RemapDir(UnmappedFileName)
             Return UnmappedFileName
         Catch ex As Exception
             Logger.Error_("GetUserMappedFileName", ex.Message)

@@ -154,7 +154,7 @@ Partial Public Class MainScreen
                                       q.Field(Of String)("mi_Body").ToString.Contains(SearchText.Trim)
                                 Select q
                     ElseIf SearchAllFields Then
-                        query = From q In query Where ContainsWords(q, "AllFields", SearchText, SearchCondition) Select q
+                        query = From q In query Where ContainsWords(q, AddFields("mi_Subject", "mi_Title", "mi_Body", "mi_DBRef", "mi_From", "mi_To", "mi_CC", "mi_BCC", "mi_Attachments"), SearchText, SearchCondition) Select q
                     Else
                         If SearchSubject And SearchBody Then
                             query = From q In query Where ContainsWords(q, "mi_Subject", SearchText, SearchCondition) OrElse ContainsWords(q, "mi_Body", SearchText, SearchCondition) Select q

@@ -59,15 +59,24 @@ Public Class FiledMail
         Return FullName
     End Function
 
-    ''' <summary>A gzip'ed mailtofileindex.xml.gz listing the given files as MailItem rows.</summary>
+    ''' <summary>
+    ''' A gzip'ed mailtofileindex.xml.gz listing the given files as MailItem rows, their paths written
+    ''' with backslashes as MailToFile writes them (MONO_IOMAP reads them).
+    ''' </summary>
     Public Sub Index(Dir As String, ParamArray Rows As String()())
         Dim Cols = {"mi_MsgFile", "mi_MailID", "mi_Title", "mi_Subject", "mi_From", "mi_To", "mi_CC", "mi_BCC", "mi_MailToFile", "mi_InOut", "mi_OutlookVersion", "mi_WindowsVersion", "mi_Attachments", "mi_DBRef", "mi_Database", "mi_Body", "mi_Conversation"}
         Dim Doc As New XElement("DirectoryInfo",
-            From r In Rows Select New XElement("MailItem", Cols.Select(Function(c, i) New XElement(c, If(i < r.Length, r(i), "")))))
+            From r In Rows Select New XElement("MailItem", Cols.Select(Function(c, i) New XElement(c, If(i = 0, r(i).Replace("/", "\"), If(i < r.Length, r(i), ""))))))
         Using f = File.Create(Path.Combine(Dir, "mailtofileindex.xml.gz")), z As New GZipStream(f, CompressionMode.Compress)
             Doc.Save(z)
         End Using
     End Sub
+
+    Public Function ReadIndex(Dir As String) As String
+        Using f = File.OpenRead(Path.Combine(Dir, "mailtofileindex.xml.gz")), z As New GZipStream(f, CompressionMode.Decompress), r As New StreamReader(z)
+            Return r.ReadToEnd
+        End Using
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each k In Keys

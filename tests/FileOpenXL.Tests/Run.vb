@@ -1,6 +1,9 @@
 Imports System.Reflection
 Imports FileOpenXL
 
+' One program window at a time: WinForms under Mono runs the tests one after another.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ' Starts FileOpenXL's main form the way the program does (the MainScreen default instance) and
 ' calls its event handlers by name, as the controls would.
 Public Module Run
