@@ -36,20 +36,25 @@ Public Class Answers
             Dim Text = Field(f, "msgbox_text")
             If Text IsNot Nothing Then Said.Add(CStr(Text.GetValue(f)))
             Dim Reply As Object = If(Replies.Count > 0, Replies.Dequeue, DialogResult.Cancel)
-            If TypeOf Reply Is DialogResult Then
-                f.DialogResult = CType(Reply, DialogResult)
-            ElseIf TypeOf Reply Is Action(Of Form) Then
-                CType(Reply, Action(Of Form))(f)
-            ElseIf f.GetType.Name = "DialogForm" Then
-                Dim Dialog = Field(f, "owner").GetValue(f)
-                Field(Dialog, "selectedPath").SetValue(Dialog, CStr(Reply))
-                f.DialogResult = DialogResult.OK
-            Else
-                Dim Box = Descendants(f).OfType(Of TextBox).First
-                Box.Text = CStr(Reply)
-                If f.AcceptButton IsNot Nothing Then f.AcceptButton.PerformClick() Else f.DialogResult = DialogResult.OK
-            End If
+            ' Answered after this tick, so a window the answer opens gets its own tick.
+            f.BeginInvoke(New Action(Sub() Answer(f, Reply)))
         Next
+    End Sub
+
+    Private Shared Sub Answer(f As Form, Reply As Object)
+        If TypeOf Reply Is DialogResult Then
+            f.DialogResult = CType(Reply, DialogResult)
+        ElseIf TypeOf Reply Is Action(Of Form) Then
+            CType(Reply, Action(Of Form))(f)
+        ElseIf f.GetType.Name = "DialogForm" Then
+            Dim Dialog = Field(f, "owner").GetValue(f)
+            Field(Dialog, "selectedPath").SetValue(Dialog, CStr(Reply))
+            f.DialogResult = DialogResult.OK
+        Else
+            Dim Box = Descendants(f).OfType(Of TextBox).First
+            Box.Text = CStr(Reply)
+            If f.AcceptButton IsNot Nothing Then f.AcceptButton.PerformClick() Else f.DialogResult = DialogResult.OK
+        End If
     End Sub
 
     Public Shared Function Descendants(c As Control) As IEnumerable(Of Control)
