@@ -248,7 +248,9 @@ Partial Public Class MainScreen
 
                 ' Visibility, header text and widths are applied only on the first bind or on
                 ' request. Display order and sort are reapplied on every bind.
-                If _FirstTime2 Or OverrideColumns Then
+                ' Mono's grid makes new columns on every bind (the hidden first column shows again):
+                ' they are set up again as on the first bind.
+                If _FirstTime2 Or OverrideColumns Or .Columns(0).Visible <> dgvColInfo.Columns(0).Visible Then
                     For i As Integer = 0 To dgvColInfo.Columns.Count - 1
                         .Columns(i).Visible = dgvColInfo.Columns(i).Visible
                         If .Columns(i).Visible Then

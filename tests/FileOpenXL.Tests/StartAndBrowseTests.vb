@@ -131,5 +131,7 @@ Public Class StartAndBrowseTests
         Screen = Start()
 
         Assert.Equal(New Drawing.Size(820, 610), Screen.Size)
+        Assert.Equal(333, Screen.dgvMsgData.Columns("mi_Title").Width)
+        Assert.False(Screen.dgvMsgData.Columns("mi_MsgFile").Visible)
     End Sub
 End Class
