@@ -1,3 +1,4 @@
+Imports Microsoft.Win32
 Imports FileOpenXL
 
 ' F15-F18: the Find dialog over a folder and its subfolders, filtering the rows, finding text in
@@ -46,6 +47,29 @@ Public Class SearchTests
         End Using
 
         Assert.Equal({"Invoice", "Lunch"}, Titles())
+    End Sub
+
+    <Fact>
+    Public Sub SearchResultsGoToExcelWithTheExtraBox()
+        Mail.UserSetting("Extra", "True")
+        Dim Docs = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
+        Dim Before = Directory.GetFiles(Docs, "FileOpenXL Export *.csv")
+        Registry.ClassesRoot.CreateSubKey("Excel.Application").Close()
+        Try
+            Using A As New Answers(New Action(Of Form)(Sub(f)
+                                                           CType(f, Global.FileOpenXL.Find).chkExcel.Checked = True
+                                                           Find("invoice")(f)
+                                                       End Sub), DialogResult.Yes)
+                Handler(Screen, "tsmiFind_Click")
+            End Using
+            Dim Csv = Directory.GetFiles(Docs, "FileOpenXL Export *.csv").Except(Before).Single
+            Dim Lines = File.ReadAllLines(Csv)
+            File.Delete(Csv)
+            Assert.Equal(3, Lines.Length)
+            Assert.Contains(Lines, Function(l) l.Contains("""Lunch"""))
+        Finally
+            Registry.ClassesRoot.DeleteSubKeyTree("Excel.Application", False)
+        End Try
     End Sub
 
     <Fact>

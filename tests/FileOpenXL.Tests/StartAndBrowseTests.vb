@@ -52,6 +52,24 @@ Public Class StartAndBrowseTests
     End Sub
 
     <Fact>
+    Public Sub ShortcutOpensTheFolderItPointsTo()
+        Dim Other = Mail.Folder("Other")
+        Mail.Msg(Other, "a.msg", "Elsewhere", "alice@example.org", "x")
+        Dim Links = Mail.Folder("Links")
+        Dim Link = CType(New IWshRuntimeLibrary.WshShell().CreateShortcut(Path.Combine(Links, "Other.lnk")), IWshRuntimeLibrary.IWshShortcut)
+        Link.TargetPath = Other
+        Link.Save()
+        Mail.MailToFileSetting("ShortcutFolder", Links)
+        Dim Screen = Start()
+
+        Screen.tscbShortcuts.SelectedIndex = 0
+        Application.DoEvents()
+
+        Assert.Equal("Other", Screen.tv.SelectedNode.Text)
+        Assert.Equal({"Elsewhere"}, Column(Screen, "mi_Title"))
+    End Sub
+
+    <Fact>
     Public Sub DefaultFolderListsItsMsgFilesFromTheirProperties()
         Mail.Msg(Box, "a.msg", "Invoice March", "alice@example.org", "Please pay.", , "invoice.pdf")
         Mail.Msg(Box, "b.msg", "Lunch", "bob@example.org", "Lunch at noon?")
