@@ -91,10 +91,10 @@ Partial Public Class MainScreen
                 End If
 
                 If _FindForm.chkBetween.Checked Then
-                    ' This compares text, not dates, so it holds only if mi_Date and both bounds
+                    ' This compares text, not dates, so it holds only if mi_MailID and both bounds
                     ' use the same fixed-width format with the largest unit first.
                     query = From q In query
-                            Where q.Field(Of String)("mi_Date").ToString >= SearchFromTime AndAlso q.Field(Of String)("mi_Date").ToString <= SearchTillTime
+                            Where q.Field(Of String)("mi_MailID").ToString >= SearchFromTime AndAlso q.Field(Of String)("mi_MailID").ToString <= SearchTillTime
                             Select q
                 End If
 
@@ -120,7 +120,7 @@ Partial Public Class MainScreen
                     query = From q In query Where ContainsWords(q, "mi_Body", SearchText, SearchCondition) Select q
                 Else
                     If SearchFromText <> "" Then
-                        query = From q In query Where ContainsWords(q, "mi_FrName", SearchFromText, NameCondition) Select q
+                        query = From q In query Where ContainsWords(q, "mi_From", SearchFromText, NameCondition) Select q
                     End If
                     If SearchToText <> "" Then
                         query = From q In query Where ContainsWords(q, "mi_To", SearchToText, NameCondition) Select q

@@ -12,7 +12,7 @@ Public Class SearchTests
 
     Public Sub New()
         Mail.Msg(Box, "a.msg", "Invoice", "alice@example.org", "Please pay the invoice.")
-        Mail.Msg(Mail.Folder(Path.Combine("Mail", "2026")), "b.msg", "Lunch", "bob@example.org", "The invoice is attached, see you at lunch.")
+        Mail.Msg(Mail.Folder(Path.Combine("Mail", "2026")), "b.msg", "Lunch", "bob@example.org", "The invoice is attached, see you at lunch.", "2026-11-15 12-00-00 0002")
         Mail.Msg(Box, "c.msg", "Holiday", "carol@example.org", "Off next week.")
         Mail.MailToFileSetting("DefaultDirectory1", Box)
         Screen = Start()
@@ -83,6 +83,29 @@ Public Class SearchTests
             Handler(Screen, "tsmiFind_Click")
         End Using
         Assert.Equal({"Invoice", "Lunch"}, Titles())
+    End Sub
+
+    <Fact>
+    Public Sub SearchBySenderOrByDate()
+        Using A As New Answers(New Action(Of Form)(Sub(f)
+                                                       CType(f, Global.FileOpenXL.Find).txtFrom.Text = "bob"
+                                                       Find("")(f)
+                                                   End Sub))
+            Handler(Screen, "tsmiFind_Click")
+        End Using
+        Assert.Equal({"Lunch"}, Titles())
+
+        Using A As New Answers(New Action(Of Form)(Sub(f)
+                                                       Dim d = CType(f, Global.FileOpenXL.Find)
+                                                       d.txtFrom.Text = ""
+                                                       d.chkBetween.Checked = True
+                                                       d.dtpFrom.Value = New Date(2026, 11, 1)
+                                                       d.dtpTill.Value = New Date(2026, 11, 30)
+                                                       Find("")(f)
+                                                   End Sub))
+            Handler(Screen, "tsmiFind_Click")
+        End Using
+        Assert.Equal({"Lunch"}, Titles())
     End Sub
 
     <Fact>
