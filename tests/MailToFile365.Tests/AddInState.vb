@@ -27,12 +27,26 @@ Public MustInherit Class AddInState
         Return Docs
     End Function
 
+    ' A window the add-in opens modally (a message box on an error path) would wait for a user;
+    ' after 20 seconds it is closed and the test fails.
+    Private ReadOnly Watchdog As New Windows.Forms.Timer With {.Interval = 20000}
+    Private HungOn As String = ""
+
     Protected Sub New()
         ClearSettings()
+        AddHandler Watchdog.Tick, Sub()
+                                      For Each Open As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
+                                          HungOn &= "[" & Open.Text & "]"
+                                          Open.Close()
+                                      Next
+                                  End Sub
+        Watchdog.Start()
     End Sub
 
     Public Overridable Sub Dispose() Implements IDisposable.Dispose
+        Watchdog.Dispose()
         ClearSettings()
+        Assert.Equal("", HungOn)
     End Sub
 
     Private Sub ClearSettings()
