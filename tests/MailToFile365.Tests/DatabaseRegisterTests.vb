@@ -23,9 +23,19 @@ Public Class DatabaseRegisterTests
         Db.Close()
     End Sub
 
-    Private Function Record(Number As Integer) As Recordset
+    ' The fields of one record, by name.
+    Private Function Record(Number As Integer) As Dictionary(Of String, Object)
         Dim Db As Database = New DBEngine().OpenDatabase(DBFile)
-        Return Db.OpenRecordset("SELECT * FROM QryDocGeg WHERE Volgnummer = " & Number)
+        Try
+            Dim Rec As Recordset = Db.OpenRecordset("SELECT * FROM QryDocGeg WHERE Volgnummer = " & Number)
+            Dim Values As New Dictionary(Of String, Object)
+            For Each F As Field In Rec.Fields
+                Values(F.Name) = F.Value
+            Next
+            Return Values
+        Finally
+            Db.Close()
+        End Try
     End Function
 
     <Fact>
@@ -39,16 +49,14 @@ Public Class DatabaseRegisterTests
         Assert.Equal("", Received.AchterRef)
         Assert.Equal("2", Sent.Referentie)
 
-        With Record(1)
-            Assert.Equal("i", .Fields("PostInUit").Value)
-            Assert.Equal("Offer 12", .Fields("Betreft").Value)
-            Assert.Equal("Email", .Fields("SoortDocument").Value)
-            Assert.Contains("piet@klant.nl", CStr(.Fields("Geadresseerde").Value))
-        End With
-        With Record(2)
-            Assert.Equal("u", .Fields("PostInUit").Value)
-            Assert.Equal("Re: Offer 12", .Fields("Betreft").Value)
-        End With
+        Dim First = Record(1)
+        Assert.Equal("i", First("PostInUit"))
+        Assert.Equal("Offer 12", First("Betreft"))
+        Assert.Equal("Email", First("SoortDocument"))
+        Assert.Contains("piet@klant.nl", CStr(First("Geadresseerde")))
+        Dim Second = Record(2)
+        Assert.Equal("u", Second("PostInUit"))
+        Assert.Equal("Re: Offer 12", Second("Betreft"))
     End Sub
 
     <Fact>
