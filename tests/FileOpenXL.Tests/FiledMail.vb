@@ -4,27 +4,45 @@ Imports OpenMcdf
 
 ' Filed mail made for a test: a temporary folder tree with .msg files (compound files carrying
 ' MailToFile's document properties) or a mailtofileindex.xml.gz index, and the settings that
-' point FileOpenXL at it. Dispose removes the folder and the registry keys.
+' point FileOpenXL at it. Dispose removes the folder and the settings it wrote.
 Public Class FiledMail
     Implements IDisposable
 
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "foxl-" & Guid.NewGuid.ToString("N").Substring(0, 8))
-    Private Shared ReadOnly Keys As String() = {"Software\FileOpen", "Software\MailToFile"}
+    ' FileOpenXL's own key is the test's; of MailToFile's settings (shared with the add-in) only
+    ' the values FileOpenXL reads are set and removed.
+    Private Const FileOpenKey As String = "Software\FileOpen"
+    Private Shared ReadOnly MailToFileValues As String() = {"SETTINGS\DefaultDirectory1", "SETTINGS\DefaultDirectory2", "SETTINGS\DefaultDirectory3",
+        "SETTINGS\Klantenfolder", "SETTINGS\Correspondentiefolder", "SETTINGS\Anderefolder", "SETTINGS\ShortcutFolder", "SETTINGS\SaveXml", "USER_SETTINGS\MRUFolderList"}
 
     Public Sub New()
         Directory.CreateDirectory(Root)
-        For Each k In Keys
-            Registry.CurrentUser.DeleteSubKeyTree(k, False)
-        Next
+        ClearSettings()
         UserSetting("StartupScreen", "0")
+    End Sub
+
+    Private Shared Sub ClearSettings()
+        Registry.CurrentUser.DeleteSubKeyTree(FileOpenKey, False)
+        For Each v In MailToFileValues
+            Using k = Registry.CurrentUser.OpenSubKey("Software\MailToFile\" & v.Split("\"c)(0), True)
+                If k IsNot Nothing Then k.DeleteValue(v.Split("\"c)(1), False)
+            End Using
+        Next
+        For Each Name In {"Software\MailToFile\SETTINGS", "Software\MailToFile\USER_SETTINGS", "Software\MailToFile"}
+            Dim Empty As Boolean
+            Using k = Registry.CurrentUser.OpenSubKey(Name)
+                Empty = k IsNot Nothing AndAlso k.ValueCount = 0 AndAlso k.SubKeyCount = 0
+            End Using
+            If Empty Then Registry.CurrentUser.DeleteSubKey(Name, False)
+        Next
     End Sub
 
     Public Sub UserSetting(Name As String, Value As String)
         Registry.CurrentUser.CreateSubKey("Software\FileOpen\USER_SETTINGS").SetValue(Name, Value)
     End Sub
 
-    Public Sub MailToFileSetting(Name As String, Value As String)
-        Registry.CurrentUser.CreateSubKey("Software\MailToFile\SETTINGS").SetValue(Name, Value)
+    Public Sub MailToFileSetting(Name As String, Value As String, Optional Section As String = "SETTINGS")
+        Registry.CurrentUser.CreateSubKey("Software\MailToFile\" & Section).SetValue(Name, Value)
     End Sub
 
     Public Function Folder(Name As String) As String
@@ -79,9 +97,7 @@ Public Class FiledMail
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each k In Keys
-            Registry.CurrentUser.DeleteSubKeyTree(k, False)
-        Next
+        ClearSettings()
         Try
             Directory.Delete(Root, True)
         Catch

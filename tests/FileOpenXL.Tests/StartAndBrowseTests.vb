@@ -18,7 +18,7 @@ Public Class StartAndBrowseTests
     Public Sub StartReadsSettingsFoldersMruAndShortcuts()
         Dim Other = Mail.Folder("Other")
         Mail.MailToFileSetting("DefaultDirectory1", Box)
-        Registry.CurrentUser.CreateSubKey("Software\MailToFile\USER_SETTINGS").SetValue("MRUFolderList", Other)
+        Mail.MailToFileSetting("MRUFolderList", Other, "USER_SETTINGS")
         Dim Links = Mail.Folder("Links")
         Dim Link = CType(New IWshRuntimeLibrary.WshShell().CreateShortcut(Path.Combine(Links, "Archive.lnk")), IWshRuntimeLibrary.IWshShortcut)
         Link.TargetPath = Other
@@ -41,12 +41,13 @@ Public Class StartAndBrowseTests
         Dim Made = Not Directory.Exists(AppDir)
         Directory.CreateDirectory(AppDir)
         Dim Ini = Path.Combine(AppDir, "mailtofile.ini")
+        Dim Kept As String = If(File.Exists(Ini), File.ReadAllText(Ini), Nothing)
         File.WriteAllText(Ini, "[SETTINGS]" & vbCrLf & "DefaultDirectory1=" & Box & vbCrLf)
         Try
             Dim Screen = Start()
             Assert.Equal(Box, Screen.tscbDirectories.Items(0).ToString)
         Finally
-            File.Delete(Ini)
+            If Kept Is Nothing Then File.Delete(Ini) Else File.WriteAllText(Ini, Kept)
             If Made Then Directory.Delete(AppDir, True)
         End Try
     End Sub
