@@ -4,22 +4,23 @@ Imports Microsoft.Win32
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ' The add-in keeps its settings in the registry (HKCU\Software\MailToFile, ...\FileOpen) and its
-' log and shortcuts in MailToFile_App under My Documents. Each test starts with no settings and a
-' fresh REG, and ends the same way; an empty MailToFile_App folder that the tests made goes at the end.
+' log and shortcuts in MailToFile_App under My Documents. The tests run with a home folder of
+' their own (test.runsettings sets HOME, where Mono keeps HKEY_CURRENT_USER and My Documents), so
+' no one's settings are touched; each test starts with no settings and a fresh REG, and ends the
+' same way, and the home folder goes at the end.
 Public MustInherit Class AddInState
     Implements IDisposable
 
     ' My Documents; the add-in adds its parts with backslashes (MONO_IOMAP maps them).
-    Protected Shared ReadOnly MyDocuments As String = WatchAppFolder()
+    Protected Shared ReadOnly MyDocuments As String = WatchHome()
 
-    Private Shared Function WatchAppFolder() As String
+    Private Shared Function WatchHome() As String
         Dim Docs As String = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
-        Dim AppFolder As String = Path.Combine(Docs, "MailToFile_App")
-        If Not Directory.Exists(AppFolder) Then
+        If Path.GetFileName(Docs) = "m2f-tests-home" Then
             AddHandler AppDomain.CurrentDomain.ProcessExit,
                 Sub()
                     Try
-                        Directory.Delete(AppFolder)
+                        Directory.Delete(Docs, True)
                     Catch ex As IOException
                     End Try
                 End Sub
