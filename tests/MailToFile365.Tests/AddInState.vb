@@ -7,7 +7,7 @@ Imports Microsoft.Win32
 ' log and shortcuts in MailToFile_App under My Documents. The tests run with a home folder of
 ' their own (test.runsettings sets HOME, where Mono keeps HKEY_CURRENT_USER and My Documents), so
 ' no one's settings are touched; each test starts with no settings and a fresh REG, and ends the
-' same way, and the home folder goes at the end.
+' same way.
 Public MustInherit Class AddInState
     Implements IDisposable
 
@@ -15,17 +15,7 @@ Public MustInherit Class AddInState
     Protected Shared ReadOnly MyDocuments As String = WatchHome()
 
     Private Shared Function WatchHome() As String
-        Dim Docs As String = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
-        If Path.GetFileName(Docs) = "m2f-tests-home" Then
-            AddHandler AppDomain.CurrentDomain.ProcessExit,
-                Sub()
-                    Try
-                        Directory.Delete(Docs, True)
-                    Catch ex As IOException
-                    End Try
-                End Sub
-        End If
-        Return Docs
+        Return Environment.GetFolderPath(Environment.SpecialFolder.Personal)
     End Function
 
     ' A window the add-in opens modally (a message box on an error path) would wait for a user;
