@@ -53,6 +53,18 @@ Public Class StartAndBrowseTests
     End Sub
 
     <Fact>
+    Public Sub ReloadOfTheFolderListTakesNewDefaultFolders()
+        Mail.MailToFileSetting("DefaultDirectory1", Box)
+        Dim Screen = Start()
+        Dim Other = Mail.Folder("Other")
+        Mail.MailToFileSetting("DefaultDirectory2", Other)
+
+        Handler(Screen, "tsbtnRefresh_Click")
+
+        Assert.Contains(Other, Screen.tscbDirectories.Items.Cast(Of Object).Select(Function(o) o.ToString))
+    End Sub
+
+    <Fact>
     Public Sub ShortcutOpensTheFolderItPointsTo()
         Dim Other = Mail.Folder("Other")
         Mail.Msg(Other, "a.msg", "Elsewhere", "alice@example.org", "x")
