@@ -75,6 +75,8 @@ Partial Public Class MainScreen
                 End If
 
                 .AutoGenerateColumns = True
+                ' Mono's grid drops its columns when bound with AutoGenerateColumns off: bind again.
+                If .Columns.Count = 0 Then .DataSource = Nothing : SetDgvDataSource(_DataFilter)
                 .Refresh()
 
             End With

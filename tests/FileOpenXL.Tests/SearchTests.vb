@@ -122,28 +122,22 @@ Public Class SearchTests
         Assert.Equal(Before, Titles())
     End Sub
 
-    ' The rows the filter hands to the grid (Mono's grid shows none of them after a rebind with
-    ' AutoGenerateColumns off).
-    Private Function Filtered() As List(Of String)
-        Return CType(Screen.dgvMsgData.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(r) r("mi_Title").ToString).OrderBy(Function(t) t).ToList
-    End Function
-
     <Fact>
     Public Sub FilterKeepsTheRowsWithTheWordAndNarrowsFurther()
         Using A As New Answers("i")
             Handler(Screen, "FilterDataToolStripMenuItem_Click")
         End Using
-        Assert.Equal({"Holiday", "Invoice"}, Filtered())
+        Assert.Equal({"Holiday", "Invoice"}, Titles())
 
         Using A As New Answers("week")
             Handler(Screen, "FilterDataToolStripMenuItem_Click")
         End Using
-        Assert.Equal({"Holiday"}, Filtered())
+        Assert.Equal({"Holiday"}, Titles())
 
         Using A As New Answers(DialogResult.Cancel)
             Handler(Screen, "FilterDataToolStripMenuItem_Click")
         End Using
-        Assert.Equal({"Holiday"}, Filtered())
+        Assert.Equal({"Holiday"}, Titles())
     End Sub
 
     <Fact>
