@@ -5,7 +5,7 @@ Imports Microsoft.Win32
 
 ' The add-in keeps its settings in the registry (HKCU\Software\MailToFile, ...\FileOpen) and its
 ' log and shortcuts in MailToFile_App under My Documents. The tests run with a home folder of
-' their own (test.runsettings sets HOME, where Mono keeps HKEY_CURRENT_USER and My Documents), so
+' their own (the project file sets HOME, where Mono keeps HKEY_CURRENT_USER and My Documents), so
 ' no one's settings are touched; each test starts with no settings and a fresh REG, and ends the
 ' same way.
 Public MustInherit Class AddInState
