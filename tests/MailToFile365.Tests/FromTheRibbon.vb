@@ -29,6 +29,13 @@ Public MustInherit Class FromTheRibbon
         Unexpected.Clear()
     End Sub
 
+    ' GetUpdateInfo (maintenance, registration) turns the log off for the session when the update
+    ' site doesn't answer, as it never does here; the next test starts with it on.
+    Public Overrides Sub Dispose()
+        PublicValues.SkipLog = False
+        MyBase.Dispose()
+    End Sub
+
     Protected Sub Click(Id As String, ParamArray Steps() As Func(Of Form, Boolean))
         Work(Sub() Call New RibbonM2F().R_Action(New RibbonButton(Id)), Steps)
     End Sub
