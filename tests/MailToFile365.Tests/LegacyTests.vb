@@ -1,0 +1,33 @@
+Imports System.IO
+Imports MailToFile365
+Imports Microsoft.Office.Interop.Outlook
+
+' M7: Legacy takes in mail filed earlier (.msg files in a Windows folder, subfolders included) and
+' gives each the name filing gives it.
+Public Class LegacyTests
+    Inherits FromTheRibbon
+
+    Private ReadOnly Filed As String = Path.Combine(Path.GetTempPath(), "m2f-legacy-" & Guid.NewGuid.ToString("N"))
+
+    Public Overrides Sub Dispose()
+        Directory.Delete(Filed, True)
+        MyBase.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub EarlierFiledMailGetsTheNameFilingGives()
+        Directory.CreateDirectory(Path.Combine(Filed, "Klant"))
+        Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderInbox).Items(1).SaveAs(Path.Combine(Filed, "Klant", "Offer 12.msg"), OlSaveAsType.olMSG)
+
+        ' The add-in warns that the stand-in is online, and goes on.
+        Click("M2F_Leg", Answer("OK"),
+              Use(Of clsLecagy)(Sub(Form)
+                                    Form.txtWindowsFolder.Text = Filed
+                                    Form.chkSubdirs.Checked = True
+                                    Form.btnOK.PerformClick()
+                                End Sub))
+        Assert.Equal("", String.Join(" | ", Unexpected))
+        Assert.Equal({"Offer 12 [»Me][2024-05-01 10.00.00].msg"},
+                     Directory.GetFiles(Path.Combine(Filed, "Klant")).Select(Function(F) Path.GetFileName(F)))
+    End Sub
+End Class
