@@ -650,9 +650,9 @@ Module AutoArchive
             End If
             Dim FoundOutlookFolder As Redemption.RDOFolder
             Try
-                ' The full path is looked up from the Inbox's parent folder. Any exception here is
+                ' The folder is looked up by its name (the path's last part) among the top folders of the store. Any exception here is
                 ' reported as folder not found.
-                FoundOutlookFolder = theRDOStore.GetDefaultFolder(Redemption.rdoDefaultFolders.olFolderInbox).Parent.Folders(OutlookFolder)
+                FoundOutlookFolder = theRDOStore.GetDefaultFolder(Redemption.rdoDefaultFolders.olFolderInbox).Parent.Folders(Mid(OutlookFolder, InStrRev(OutlookFolder, "\") + 1))
             Catch ex As Exception
                 If bMsg Then
                     MsgBox("Outlook folder not found in Store " & theOutlookStore, MsgBoxStyle.Exclamation, "MailToFile")

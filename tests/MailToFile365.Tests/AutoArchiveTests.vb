@@ -1,0 +1,61 @@
+Imports System.IO
+Imports DocumentFormat.OpenXml
+Imports DocumentFormat.OpenXml.Packaging
+Imports DocumentFormat.OpenXml.Wordprocessing
+Imports MailToFile365
+Imports Microsoft.Office.Interop.Outlook
+
+' M8: auto-archive rules. A rule names an Outlook folder, a rule document (a Word table: under a
+' header row one line per archive rule, with the words the subject, recipients, sender and
+' attachments must hold, the folder to file into and whether to delete) and a schedule. The
+' button shows only for the Auto Archive edition (131072); these tests start behind that check.
+Public Class AutoArchiveTests
+    Inherits FromTheRibbon
+
+    Private ReadOnly Work As String = Path.Combine(Path.GetTempPath(), "m2f-archive-" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly Target As String = Path.Combine(Work, "Archive")
+
+    Public Sub New()
+        Directory.CreateDirectory(Target)
+    End Sub
+
+    Public Overrides Sub Dispose()
+        InteropForms.frmAutoArchive?.Dispose()
+        Directory.Delete(Work, True)
+        MyBase.Dispose()
+    End Sub
+
+    ' A rule document with one archive rule: mail whose subject holds Subject goes to Folder.
+    Private Sub WriteRuleDoc(FileName As String, Subject As String, Folder As String)
+        Dim Cells = Function(Texts As String()) New TableRow(Texts.Select(Function(T) New TableCell(New Paragraph(New Run(New Text(T))))))
+        Using Doc = WordprocessingDocument.Create(FileName, WordprocessingDocumentType.Document)
+            Doc.AddMainDocumentPart().Document = New Document(New Body(New Table(
+                Cells({"Nr", "Name", "Subject", "Recipients", "Sender", "Attachments", "Folder", "Delete"}),
+                Cells({"1", "Offers", Subject, "", "", "", Folder, "no"}))))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ARuleAddedAndRunNowFilesTheMailItsDocumentNames()
+        Dim RuleDoc As String = Path.Combine(Work, "Rules.docx")
+        WriteRuleDoc(RuleDoc, "Offer", Target)
+        Dim Inbox As String = Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderInbox).FolderPath
+
+        Click("M2F_AutoArchive",
+              Use(Of clsAutoArchive)(Sub(Form) Form.btnRulesAdd.PerformClick()),
+              Use(Of clsArchiveRule)(Sub(Form)
+                                         Form.OutlookFolder = Inbox
+                                         Form.RuleDocFolder = Work
+                                         Form.RuleDocName = "Rules.docx"
+                                         Form.ScheduledDayTime = "Daily@07:30"
+                                         Form.btnSave.PerformClick()
+                                     End Sub),
+              Use(Of clsAutoArchive)(Sub(Form)
+                                         Form.dgvRules.Rows(0).Selected = True
+                                         Form.btnArchiveSelected.PerformClick()
+                                     End Sub))
+        Assert.Equal("", String.Join(" | ", Unexpected))
+        Assert.Equal(Inbox & "*False*" & Work & "*Rules.docx*Daily@07:30", StoredSetting("AA_Rules"))
+        Assert.Single(Directory.GetFiles(Target, "*.msg", SearchOption.AllDirectories))
+    End Sub
+End Class
