@@ -343,11 +343,11 @@ Public Class clsAutoArchive
                     ExecutedIdx = sel_Row.Index
                     dgvRules.Rows.Remove(sel_Row)
                     If m_ArchiveRules <> "" Then
-                        ' The last rule in AA_Rules has no trailing "|", so it is removed without
-                        ' a separator. Any other rule is removed together with the "|" that
+                        ' The last rule in AA_Rules has no trailing "|", so it is removed with the
+                        ' "|" before it. Any other rule is removed together with the "|" that
                         ' follows it.
                         If CStr(m_ArchiveRules).ToLower.EndsWith(rulestring.ToLower) Then
-                            m_ArchiveRules = CStr(m_ArchiveRules).Replace(rulestring, "")
+                            m_ArchiveRules = CStr(m_ArchiveRules).Replace(rulestring, "").TrimEnd("|"c)
                         Else
                             m_ArchiveRules = CStr(m_ArchiveRules).Replace(rulestring & "|", "")
                         End If

@@ -20,9 +20,17 @@ Public Class AutoArchiveTests
     End Sub
 
     Public Overrides Sub Dispose()
+        ' The screen reads the rules once, when it is made.
         InteropForms.frmAutoArchive?.Dispose()
+        InteropForms.frmAutoArchive = Nothing
         Directory.Delete(Work, True)
         MyBase.Dispose()
+    End Sub
+
+    ' Auto-archive on, its timer ticking every 0.02 minutes.
+    Protected Overrides Sub Prepare()
+        Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\MailToFile\SETTINGS").SetValue("AutoArchive", "true")
+        Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\MailToFile\SETTINGS").SetValue("AA_Interval", "0.02")
     End Sub
 
     ' A rule document with one archive rule: mail whose subject holds Subject goes to Folder.
@@ -57,5 +65,51 @@ Public Class AutoArchiveTests
         Assert.Equal("", String.Join(" | ", Unexpected))
         Assert.Equal(Inbox & "*False*" & Work & "*Rules.docx*Daily@07:30", StoredSetting("AA_Rules"))
         Assert.Single(Directory.GetFiles(Target, "*.msg", SearchOption.AllDirectories))
+    End Sub
+
+    ' Started from the screen, the timer runs each rule whose day and time have come, once a day.
+    <Fact>
+    Public Sub TheTimerRunsADueRuleOnce()
+        WriteRuleDoc(Path.Combine(Work, "Rules.docx"), "Offer", Target)
+        Dim Sent As String = Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderSentMail).FolderPath
+        INIRegistryLib.SetM2FRegValue(INIRegistryLib.M2FRegType.MailToFile_SETTINGS, "AA_Rules", Sent & "*False*" & Work & "*Rules.docx*Daily@00:01")
+
+        Click("M2F_AutoArchive", Use(Of clsAutoArchive)(Sub(Form) Form.btnArchiveStart.PerformClick()))
+        Dim Waited As Integer = 0
+        Do While Waited < 6000
+            Windows.Forms.Application.DoEvents()
+            Threading.Thread.Sleep(50) : Waited += 50
+        Loop
+        Click("M2F_AutoArchive", Use(Of clsAutoArchive)(Sub(Form) Form.btnArchiveStop.PerformClick()))
+        Assert.Equal("", String.Join(" | ", Unexpected))
+        Assert.Equal({"Re Offer 12"}, Directory.GetFiles(Target, "*.msg", SearchOption.AllDirectories).Select(Function(F) Path.GetFileName(F).Substring(0, 11)))
+    End Sub
+
+    <Fact>
+    Public Sub RulesEditedAndRemovedAreKeptInTheSettings()
+        WriteRuleDoc(Path.Combine(Work, "Rules.docx"), "Offer", Target)
+        Dim Inbox As String = Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderInbox).FolderPath
+        Dim Sent As String = Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderSentMail).FolderPath
+        INIRegistryLib.SetM2FRegValue(INIRegistryLib.M2FRegType.MailToFile_SETTINGS, "AA_Rules",
+            Inbox & "*False*" & Work & "*Rules.docx*Daily@07:30|" & Sent & "*False*" & Work & "*Rules.docx*Friday@17:00")
+
+        Click("M2F_AutoArchive",
+              Use(Of clsAutoArchive)(Sub(Form)
+                                         Form.dgvRules.Rows(0).Selected = True
+                                         Form.btnRulesEdit.PerformClick()
+                                     End Sub),
+              Use(Of clsArchiveRule)(Sub(Form)
+                                         Form.ScheduledDayTime = "Monday@08:00"
+                                         Form.btnSave.PerformClick()
+                                     End Sub),
+              Use(Of clsAutoArchive)(Sub(Form)
+                                         Form.dgvRules.ClearSelection()
+                                         Form.dgvRules.Rows(1).Selected = True
+                                         Form.btnRulesRemove.PerformClick()
+                                     End Sub),
+              Answer("Yes"),
+              Use(Of clsAutoArchive)(Sub(Form) Form.btnSaveClose.PerformClick()))
+        Assert.Equal("", String.Join(" | ", Unexpected))
+        Assert.Equal(Inbox & "*False*" & Work & "*Rules.docx*Monday@08:00", StoredSetting("AA_Rules"))
     End Sub
 End Class

@@ -24,9 +24,16 @@ Public MustInherit Class FromTheRibbon
     End Class
 
     Protected Sub New()
+        ' Windows names the temporary folder %temp%, where the add-in makes its mailtofile.tmp.
+        Environment.SetEnvironmentVariable("temp", IO.Path.GetTempPath())
+        Prepare()
         Outlook.Session.Logon()
         CType(Outlook.Explorers.Add(Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderInbox)), _Explorer).Activate()
         Unexpected.Clear()
+    End Sub
+
+    ' Settings the add-in reads as it logs on.
+    Protected Overridable Sub Prepare()
     End Sub
 
     ' GetUpdateInfo (maintenance, registration) turns the log off for the session when the update
