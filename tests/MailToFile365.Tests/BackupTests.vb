@@ -30,4 +30,37 @@ Public Class BackupTests
         Assert.Equal("", String.Join(" | ", Unexpected))
         Assert.Equal("/srv/Correspondence", StoredSetting("DefaultDirectory2"))
     End Sub
+
+    ' Every kind of value comes back as it was, names with quotes and backslashes, subkeys
+    ' included; a file that names a key outside MailToFile's is no backup.
+    <Fact>
+    Public Sub EveryKindOfValueComesBackFromTheBackupFile()
+        Using Key = Registry.CurrentUser.CreateSubKey("Software\MailToFile\EMAIL_INFO\24.17")
+            Key.SetValue("Body", "line 1" & vbCrLf & "line ""2"" \ end", RegistryValueKind.String)
+            Key.SetValue("Path ""x"" \y", "%TEMP%\m2f", RegistryValueKind.ExpandString)
+            Key.SetValue("Count", 10, RegistryValueKind.DWord)
+            Key.SetValue("Big", 1L << 40, RegistryValueKind.QWord)
+            Key.SetValue("List", {"a", "b c"}, RegistryValueKind.MultiString)
+            Key.SetValue("Raw", New Byte() {0, 1, 254}, RegistryValueKind.Binary)
+        End Using
+        Dim Form As New clsBackup
+        Form.MakeBackup(BackupFile)
+        Registry.CurrentUser.DeleteSubKeyTree("Software\MailToFile")
+
+        Assert.True(Form.IsBackupFile(BackupFile))
+        Form.RestoreBackup(BackupFile)
+        Using Key = Registry.CurrentUser.OpenSubKey("Software\MailToFile\EMAIL_INFO\24.17")
+            Assert.Equal("line 1" & vbCrLf & "line ""2"" \ end", Key.GetValue("Body"))
+            Assert.Equal("%TEMP%\m2f", Key.GetValue("Path ""x"" \y", Nothing, RegistryValueOptions.DoNotExpandEnvironmentNames))
+            Assert.Equal(RegistryValueKind.ExpandString, Key.GetValueKind("Path ""x"" \y"))
+            Assert.Equal(10, Key.GetValue("Count"))
+            Assert.Equal(1L << 40, Key.GetValue("Big"))
+            Assert.Equal({"a", "b c"}, Key.GetValue("List"))
+            Assert.Equal(New Byte() {0, 1, 254}, Key.GetValue("Raw"))
+        End Using
+
+        File.AppendAllText(BackupFile, vbCrLf & "[HKEY_CURRENT_USER\Software\Other]" & vbCrLf, Text.Encoding.Unicode)
+        Assert.False(Form.IsBackupFile(BackupFile))
+        Form.Dispose()
+    End Sub
 End Class
