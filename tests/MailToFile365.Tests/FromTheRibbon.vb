@@ -24,8 +24,9 @@ Public MustInherit Class FromTheRibbon
     End Class
 
     Protected Sub New()
-        ' Windows names the temporary folder %temp%, where the add-in makes its mailtofile.tmp.
-        Environment.SetEnvironmentVariable("temp", IO.Path.GetTempPath())
+        ' Windows names the temporary folder %temp%, where the add-in makes its mailtofile.tmp; the
+        ' test run has one of its own (runs at the same time would share mailtofile.tmp).
+        Environment.SetEnvironmentVariable("temp", IO.Path.Combine(MyDocuments, "Temp"))
         Prepare()
         Outlook.Session.Logon()
         CType(Outlook.Explorers.Add(Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderInbox)), _Explorer).Activate()

@@ -1,0 +1,34 @@
+Imports MailToFile365
+
+' M9 from the ribbon: the Options screen shows the settings, and what is chosen there is what it
+' shows at the next open.
+Public Class RibbonOptionsJobTests
+    Inherits FromTheRibbon
+
+    Public Sub New()
+        ' An existing folder, so the screen makes no Shortcuts folder of its own.
+        LanReg.REG().ShortcutFolder = MyDocuments
+    End Sub
+
+    <Fact>
+    Public Sub TheScreenShowsTheDatePrefixChosenAtTheLastOpen()
+        LanReg.REG().UsePrefix = True
+        LanReg.REG().PrefixDate = "yyyyMMdd"
+        Dim Shown As String = ""
+        Click("M2F_Options",
+              Use(Of clsOptions)(Sub(Screen)
+                                     Shown = Screen.cboDateFirst.SelectedIndex & " " & Screen.txtDatePrefix.Text
+                                     Screen.txtDatePrefix.Text = "yyyy-MM-dd"
+                                     Screen.btnOK.PerformClick()
+                                 End Sub))
+        Assert.Equal("2 yyyyMMdd", Shown)
+
+        Click("M2F_Options",
+              Use(Of clsOptions)(Sub(Screen)
+                                     Shown = Screen.cboDateFirst.SelectedIndex & " " & Screen.txtDatePrefix.Text
+                                     Screen.btnCancel.PerformClick()
+                                 End Sub))
+        Assert.Equal("", String.Join(" | ", Unexpected))
+        Assert.Equal("2 yyyy-MM-dd", Shown)
+    End Sub
+End Class
