@@ -19,6 +19,9 @@ Public Class LegacyTests
         Directory.CreateDirectory(Path.Combine(Filed, "Klant"))
         Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderInbox).Items(1).SaveAs(Path.Combine(Filed, "Klant", "Offer 12.msg"), OlSaveAsType.olMSG)
 
+        ' A new status screen: one older than a second brings itself to the front through user32,
+        ' which isn't there under Mono, and Legacy then leaves the folder (see README).
+        PublicValues.DestroyStScr()
         ' The add-in warns that the stand-in is online, and goes on.
         Click("M2F_Leg", Answer("OK"),
               Use(Of clsLecagy)(Sub(Form)
