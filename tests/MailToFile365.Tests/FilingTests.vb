@@ -59,7 +59,8 @@ Public MustInherit Class Filing
         AddHandler Act.Tick, Sub()
                                  Dim Others As Boolean = False
                                  For Each Open As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form).ToList()
-                                     If Not Open.Visible OrElse TypeOf Open Is clsInteractor OrElse TypeOf Open Is frmDragDrop Then Continue For
+                                     ' The dialog, the pad and the host's own windows (an open mail) stay.
+                                     If Not Open.Visible OrElse TypeOf Open Is clsInteractor OrElse TypeOf Open Is frmDragDrop OrElse Open.GetType().Assembly Is GetType(ApplicationClass).Assembly Then Continue For
                                      Others = True
                                      If TypeOf Open Is clsInfoScreen Then Open.Close() : Continue For
                                      Shown.Add(Open.Text)
