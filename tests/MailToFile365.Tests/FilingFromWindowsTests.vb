@@ -5,9 +5,53 @@ Imports MailToFile365
 Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop.Outlook
 
-' Filing from the drag-and-drop pad (M5).
+' Filing from an open mail (M3), on send (M4) and from the drag-and-drop pad (M5).
 Public Class FilingFromWindowsTests
     Inherits Filing
+
+    ' The add-in's wrapper of the one open mail window. Its NewInspector handler first logs the
+    ' caption of the window in front through user32, which is not here, and so drops the window;
+    ' the wrapper is made by the call behind it.
+    Private Function OpenWindow() As IInsp
+        AddInCode.RunNewInspector(Outlook.Inspectors(1), 0, 0, Nothing, False, False)
+        Return PublicValues.MainAddIn.GetOLActiveIInspectors(False).Single()
+    End Function
+
+    <Fact>
+    Public Sub TheOpenMailIsFiledFromItsWindow()
+        Dim Mail As Object = Deliver("Order 20")
+        Mail.Display()
+        Dim Window As IInsp = OpenWindow()
+        ' As IInsp.InScreenButton_Click calls it behind the trial check.
+        Answering(SaveIn(Target), Sub() M2FMain.Mail2File(Window.InspectorHandle, Nothing, Window.CV_Item, Window.ParentEntryID, M2FMain.SendStatus.AlreadySent))
+        Assert.Equal("", String.Join(";", Shown))
+        Assert.Equal({"Order 20 [«piet@klant.nl][2024-05-02 09.30.00].msg"}, FiledFiles())
+    End Sub
+
+    ' The dialog is answered as the mail is sent; the sent mail goes to the temp folder
+    ' MailToFile_temp and is filed from there when it arrives (ItemAdd).
+    <Fact>
+    Public Sub ASentMailIsFiledWhereTheDialogSaidOnceItIsSent()
+        LanReg.REG().ActionOnSend = True
+        Dim Mail As MailItem = CType(Outlook.CreateItem(OlItemType.olMailItem), MailItem)
+        Mail.To = "piet@klant.nl"
+        Mail.Subject = "Order 21"
+        Mail.Body = "Hello"
+        Mail.Display()
+        Dim Window As IInsp = OpenWindow()
+        Answering(SaveIn(Target),
+                  Sub()
+                      ' As RunItemSend goes on behind its trial check.
+                      UserPropsModule.delete_M2FInfo(Window.CV_Item)
+                      Window.CV_Item.NewMail = True
+                      M2FMain.Mail2File(0, Nothing, Window.CV_Item, Window.ParentEntryID, M2FMain.SendStatus.BackupSent)
+                      Assert.Empty(FiledFiles())
+                      Mail.Send()
+                  End Sub)
+        Assert.Equal("", String.Join(";", Shown))
+        Assert.Single(FiledFiles())
+        Assert.StartsWith("Order 21 [»piet@klant.nl]", FiledFiles()(0))
+    End Sub
 
     Private Class RibbonButton
         Implements IRibbonControl

@@ -59,8 +59,9 @@ Public MustInherit Class Filing
         AddHandler Act.Tick, Sub()
                                  Dim Others As Boolean = False
                                  For Each Open As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form).ToList()
-                                     ' The dialog, the pad and the host's own windows (an open mail) stay.
-                                     If Not Open.Visible OrElse TypeOf Open Is clsInteractor OrElse TypeOf Open Is frmDragDrop OrElse Open.GetType().Assembly Is GetType(ApplicationClass).Assembly Then Continue For
+                                     ' The dialog, the pad, the status screen and the host's own windows (an open mail) stay.
+                                     If Not Open.Visible OrElse TypeOf Open Is clsInteractor OrElse TypeOf Open Is frmDragDrop OrElse TypeOf Open Is clsStatusScreen OrElse
+                                         Outlook.Inspectors.Cast(Of InspectorClass).Any(Function(I) I.Form Is Open) Then Continue For
                                      Others = True
                                      If TypeOf Open Is clsInfoScreen Then Open.Close() : Continue For
                                      Shown.Add(Open.Text)
@@ -119,6 +120,9 @@ Public MustInherit Class Filing
     End Function
 
     Public Overrides Sub Dispose()
+        For Each Window As _Inspector In Outlook.Inspectors.Cast(Of _Inspector).ToList()
+            Window.Close(OlInspectorClose.olDiscard)
+        Next
         For Each F In Directory.GetFiles(Target, "*", SearchOption.AllDirectories)
             File.SetAttributes(F, FileAttributes.Normal)
         Next
