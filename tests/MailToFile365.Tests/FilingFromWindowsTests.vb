@@ -3,9 +3,11 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports MailToFile365
 Imports Microsoft.Office.Core
+Imports Microsoft.Office.Interop.Access.Dao
 Imports Microsoft.Office.Interop.Outlook
 
-' Filing from an open mail (M3), on send (M4) and from the drag-and-drop pad (M5).
+' Filing from an open mail (M3), on send (M4) and from the drag-and-drop pad (M5); the database
+' register of filed mail (M15).
 Public Class FilingFromWindowsTests
     Inherits Filing
 
@@ -81,5 +83,36 @@ Public Class FilingFromWindowsTests
         End Try
         Assert.Equal("", String.Join(";", Shown))
         Assert.Equal({"Order 22 [«piet@klant.nl][2024-05-02 09.30.00].msg"}, FiledFiles())
+    End Sub
+
+    ' With the database register on, the filed mail gets a record that points at its file.
+    <Fact>
+    Public Sub WithTheRegisterOnTheFiledMailGetsARecord()
+        Dim DBFile As String = Target & ".mdb"
+        File.WriteAllBytes(DBFile, New Byte() {})
+        Try
+            Dim Db As Database = New DBEngine().OpenDatabase(DBFile)
+            Db.Execute(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MailToFile.sql")))
+            Db.Close()
+            INIRegistryLib.SetM2FRegValue(INIRegistryLib.M2FRegType.MailToFile_SETTINGS, "GebruikDataBase", "True")
+            ' Read again, as at the next start.
+            LanReg.DestroyREG()
+            LanReg.REG().DBPath = DBFile
+
+            FileSelection(SaveIn(Target), Deliver("Order 23"))
+
+            Assert.Equal("", String.Join(";", Shown))
+            Dim Record As Recordset = New DBEngine().OpenDatabase(DBFile).OpenRecordset("SELECT * FROM QryDocGeg WHERE Volgnummer = 1")
+            Assert.Equal("Order 23", Record.Fields("Betreft").Value)
+            ' The file is named with the record's reference (year and number).
+            Assert.Single(FiledFiles())
+            Assert.Contains(" Ref ", FiledFiles()(0))
+            Assert.Contains(Now.ToString("yy") & ".1 [«piet@klant.nl][2024-05-02 09.30.00].msg", FiledFiles()(0))
+            Assert.Equal(Target & "\" & FiledFiles()(0), Record.Fields("Archief").Value)
+        Finally
+            DatabaseController.CloseDataBase()
+            DatabaseController.ResetDBStatus()
+            File.Delete(DBFile)
+        End Try
     End Sub
 End Class

@@ -26,6 +26,8 @@ Public MustInherit Class Filing
         Outlook.Session.Logon()
         Inbox = Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderInbox)
         Explorer = Outlook.Explorers.Add(Inbox)
+        ' As the start sets it when an explorer is open at logon (AddInCode.RunStartup).
+        PublicValues.pLocalTempDir = M2FMetaCollect.GetTmpSavedir()
     End Sub
 
     ' A mail with a text attachment delivered to the Inbox.
