@@ -67,6 +67,14 @@ Public MustInherit Class Filing
                                      Others = True
                                      If TypeOf Open Is clsInfoScreen Then Open.Close() : Continue For
                                      Shown.Add(Open.Text)
+                                     ' Mono's own file dialog: the file typed into its name box, then Save.
+                                     Dim NameBox As ComboBox = AllControls(Open).OfType(Of ComboBox).FirstOrDefault(Function(C) C.DropDownStyle = ComboBoxStyle.DropDown)
+                                     Dim Save As Button = AllControls(Open).OfType(Of Button).FirstOrDefault(Function(B) B.Text.Replace("&", "") = "Save")
+                                     If FileChoice <> "" AndAlso NameBox IsNot Nothing AndAlso Save IsNot Nothing Then
+                                         NameBox.Text = FileChoice
+                                         Open.BeginInvoke(New Action(AddressOf Save.PerformClick))
+                                         Continue For
+                                     End If
                                      Dim Button = Open.Controls.OfType(Of Button).FirstOrDefault(Function(B) B.Text.Replace("&", "") = MessageButton)
                                      If Button Is Nothing Then Open.Close() Else Button.PerformClick()
                                  Next
@@ -86,6 +94,18 @@ Public MustInherit Class Filing
             Act.Dispose()
         End Try
     End Sub
+
+    ' The file the simple save's file dialog is answered with.
+    Protected FileChoice As String = ""
+
+    Private Shared Iterator Function AllControls(Parent As Control) As IEnumerable(Of Control)
+        For Each C As Control In Parent.Controls
+            Yield C
+            For Each Inner In AllControls(C)
+                Yield Inner
+            Next
+        Next
+    End Function
 
     ' The save dialog's answer: save in Folder, with or without the attachments, kept in Outlook or not.
     Protected Shared Function SaveIn(Folder As String, Optional Attachments As Boolean = False, Optional KeepInOutlook As Boolean = True) As Action(Of clsInteractor)
@@ -182,6 +202,17 @@ Public Class FilingTests
         FileSelection(SaveIn(Target), Deliver("Order 8"), Deliver("Prices"))
         Assert.Equal("", String.Join(";", Shown))
         Assert.Equal({"Order 8 [«piet@klant.nl][2024-05-02 09.30.00].msg", "Prices [«piet@klant.nl][2024-05-02 09.30.00].msg"}, FiledFiles())
+    End Sub
+
+    ' The simple save (configuration "SaveAs") asks with a plain file dialog; the name chosen there
+    ' keeps the sender and date filing adds.
+    <Fact>
+    Public Sub TheSimpleSaveFilesUnderTheNameChosenInItsFileDialog()
+        LanReg.REG().ConfigKey = LanReg.REG().ConfigKeyValue2
+        FileChoice = Path.Combine(Target, "Order 30 for Piet.msg")
+        FileSelection(Nothing, Deliver("Order 30"))
+        Assert.Equal({"Save e-mail"}, Shown)
+        Assert.Equal({"Order 30 for Piet [«piet@klant.nl][2024-05-02 09.30.00].msg"}, FiledFiles())
     End Sub
 
     ' A mail filed again replaces its earlier (read-only) file.
