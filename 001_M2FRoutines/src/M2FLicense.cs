@@ -44,15 +44,16 @@ namespace M2FRoutines
             MTFLic_ClientReference = TMailToFileRelatie,
             MTFLic_EASY = TMailToFileEasy,
             MTFLic_SaveAs = TMailToFileSaveAs,
-            // Editions of the other packagings that the add-in compares with; the licence
-            // component answers none of them for MailToFile, so each has a value of its own.
+            // Editions of the other packagings that the add-in compares with. HTMTShareware is
+            // the Demo edition (its limits test 2^12) and CocoSec is EasyWare; the licence
+            // component answers none of the others for MailToFile, so each has a value of its own.
             XLFullVersion = 16,
             XLMTFTrial = 32,
             XLVNTrial = 64,
-            HTMTShareware = 256,
+            HTMTShareware = TMailToFileDemo,
             HTMTLite = 512,
             HTMTOLLite = 1024,
-            CocoSec = 2048
+            CocoSec = TMailToFileEasyWare
         }
 
         private License m_License;
@@ -307,6 +308,7 @@ namespace M2FRoutines
     // (REG.MailToFileLicense); none is an edition of TMailToFileLicense, so none is ever answered.
     public enum CgLicType { Corporate = 8192, Advanced = 16384, SingleUser = 32768, Developer = 65536 }
     public enum LicType { LtdEdition = 262144, FullVersion = 524288, Personal = 1048576, Expired = 2097152 }
-    public enum LicenseType { Registered = 4194304, Freeware = 8388608, Tryout = 16777216, OEM = 33554432 }
+    // But Tryout, the Demo edition: the drag-and-drop pad caps it as the add-in caps Demo.
+    public enum LicenseType { Registered = 4194304, Freeware = 8388608, Tryout = (int)M2FLicense.TMailToFileLicense.TMailToFileDemo, OEM = 33554432 }
     public enum ulLicType { StyleToolsOnly = 67108864 }
 }

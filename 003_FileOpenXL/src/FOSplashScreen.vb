@@ -8,8 +8,8 @@ Friend NotInheritable Class FOSplashScreen
     Friend Delegate Sub ClosedSS()
 
     ''' <summary>
-    ''' Raised only from FormClosed. Escape, a click or the exit label only hide the form, so they
-    ''' never raise it.
+    ''' Raised only from FormClosed. Escape or a click only hide the form, so they never raise it;
+    ''' the exit label ends the About dialog, which raises it.
     ''' </summary>
     Friend Event SSClosed As ClosedSS
 
@@ -91,7 +91,8 @@ Friend NotInheritable Class FOSplashScreen
 
     Private Sub lblExit_Click(sender As Object, e As EventArgs) Handles lblExit.Click
 
-        Me.Hide()
+        ' Ends the About dialog (ShowDialog): after Hide, Mono leaves the main window disabled.
+        Me.DialogResult = DialogResult.Cancel
     End Sub
 
     Private Sub lblExit_MouseHover(sender As Object, e As EventArgs) Handles lblExit.MouseHover

@@ -263,8 +263,10 @@ Partial Public Class MainScreen
                 End If
 
                 Dim S As List(Of String) = dgvColInfo.DisplayOrderColumns
+                ' Each shown column in turn goes last (just before the hidden last column under Mono,
+                ' whose grid doesn't shift the other columns), so both give the saved order.
                 For i As Integer = 0 To S.Count - 1
-                    .Columns(S(i)).DisplayIndex = i
+                    .Columns(S(i)).DisplayIndex = .Columns.Count - 1
                 Next
                 If dgvColInfo.SortDirection = "D" Then .Columns(dgvColInfo.SortColumn).HeaderCell.SortGlyphDirection = SortOrder.Descending Else .Columns(dgvColInfo.SortColumn).HeaderCell.SortGlyphDirection = SortOrder.Ascending
                 If .DataSource IsNot Nothing Then CType(.DataSource, DataTable).DefaultView.Sort = GetSortString(dgvColInfo.SortColumn, dgvColInfo.SortDirection)

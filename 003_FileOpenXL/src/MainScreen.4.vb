@@ -304,7 +304,7 @@ Partial Public Class MainScreen
                             ' Yes removes the entry from both the stored data and the grid. Cancel
                             ' stops processing the remaining selected rows.
                             RemoveXmlData(MsgName)
-                            dgvMsgData.Rows.RemoveAt(irow.Index)
+                            CType(irow.DataBoundItem, DataRowView).Delete()
                             dgvMsgData.Refresh()
                             SetDataGridViewIndexes()
                         Case MsgBoxResult.No

@@ -229,7 +229,7 @@ Partial Public Class MainScreen
                 ' later ones. For [2, 5], row 5 goes first, then row 2.
                 RowIndexes.Sort()
                 For i As Integer = RowIndexes.Count - 1 To 0 Step -1
-                    dgvMsgData.Rows.RemoveAt(RowIndexes(i))
+                    CType(dgvMsgData.Rows(RowIndexes(i)).DataBoundItem, DataRowView).Delete()
                 Next
             End If
 
@@ -441,8 +441,6 @@ Partial Public Class MainScreen
     Private Function GetUserMappedFileName(UnmappedFileName As String) As String
         Dim fi As FileInfo
         Try
-            ' A network path (\\server\share\...) is given the drive letter it is mapped to.
-            If _RemapNetwork AndAlso UnmappedFileName.StartsWith("\\") Then Return RemapDir(UnmappedFileName)
             Return UnmappedFileName
         Catch ex As Exception
             Logger.Error_("GetUserMappedFileName", ex.Message)
@@ -537,7 +535,7 @@ Partial Public Class MainScreen
             ' ones.
             RowIndexes.Sort()
             For i As Integer = RowIndexes.Count - 1 To 0 Step -1
-                dgvMsgData.Rows.RemoveAt(RowIndexes(i))
+                CType(dgvMsgData.Rows(RowIndexes(i)).DataBoundItem, DataRowView).Delete()
                 RemoveXmlData(FullNames(i))
             Next
             dgvMsgData.Refresh()

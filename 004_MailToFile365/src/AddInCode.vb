@@ -1235,7 +1235,11 @@ Err_CompareReceivers:
             flow &= "f"
             ' The window in the foreground at the moment of sending is later passed to
             ' GetCurrentIInsp to find the inspector the mail came from.
-            PreviousWindowHandle = APIs.GetForegroundWindow.ToInt32
+            Try
+                PreviousWindowHandle = APIs.GetForegroundWindow.ToInt32
+            Catch ex As System.Exception
+                PreviousWindowHandle = 0
+            End Try
             flow &= "g"
             PublicValues.LogValue("GetForegroundWindow", WindowAPICalls.LogHandle(PreviousWindowHandle))
 
@@ -1244,6 +1248,7 @@ Err_CompareReceivers:
             If PreviousWindowHandle = 0 Then
                 'If launched from Outlook, then this window is the Outlook window
                 'In this scenario the ItemSend procedure will be Inspector-delegated 
+                wndTitle = MyItem.subject
             Else
                 flow &= "h"
                 PreSelWinTit = WindowAPICalls.WindowTitle(PreviousWindowHandle)

@@ -444,7 +444,10 @@ ErrorHandler:
         Dim buf As New StringBuilder(256)
         ' Captions are cut to 255 characters, because GetWindowText keeps one of the 256 places
         ' for the terminator. This limit is above the 254 used for title comparison.
-        APIs.GetWindowText(hWnd, buf, buf.Capacity)
+        Try
+            APIs.GetWindowText(hWnd, buf, buf.Capacity)
+        Catch ex As Exception
+        End Try
         GetWindowCaption = buf.ToString()
     End Function
     Public Function GetWindowCaption2(hWnd As Integer) As String

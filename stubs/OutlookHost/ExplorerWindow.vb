@@ -1,8 +1,8 @@
 ' Outlook's explorer window, plain: the add-in's explorer ribbon controls and a "New mail" button
 ' on a toolbar, the folders as a tree, the items of the current folder as a list. The list's
-' selection is the explorer's Selection; a double-click opens the item (NewInspector); the
-' right-click menu holds the add-in's item context-menu controls. Closing the window closes the
-' explorer and shuts the add-in down.
+' selection is the explorer's Selection; a double-click opens the item (NewInspector); selected
+' rows are dragged as text, as Outlook's list drags them; the right-click menu holds the add-in's
+' item context-menu controls. Closing the window closes the explorer and shuts the add-in down.
 Imports Microsoft.Office.Interop.Outlook
 
 Public Class ExplorerWindow
@@ -20,6 +20,7 @@ Public Class ExplorerWindow
     ' The items shown (held, so that their ItemAdd/ItemRemove/ItemChange keep coming).
     Private ShownItems As Items
     Private Filling As Boolean
+    Private Pressed As New List(Of ListViewItem)
 
     Public Sub New(Host As AddInHost, Explorer As ExplorerClass)
         Me.Host = Host
@@ -47,6 +48,8 @@ Public Class ExplorerWindow
         AddHandler Explorer.FolderSwitch, AddressOf ShowFolder
         AddHandler ItemList.SelectedIndexChanged, AddressOf SelectItems
         AddHandler ItemList.DoubleClick, Sub() If ItemList.SelectedItems.Count > 0 Then CType(ItemList.SelectedItems(0).Tag, ItemCommon).Display()
+        AddHandler ItemList.MouseDown, Sub() Pressed = ItemList.SelectedItems.Cast(Of ListViewItem).ToList()
+        AddHandler ItemList.ItemDrag, AddressOf DragRows
         AddHandler ItemMenu.Opening, AddressOf ShowItemMenu
         AddHandler Activated, Sub() Explorer.Activate()
     End Sub
@@ -126,6 +129,13 @@ Public Class ExplorerWindow
         For Each Item In Wanted
             Explorer.AddToSelection(Item)
         Next
+    End Sub
+
+    ' A drag from a selected row drags the whole selection, as text (Mono's list keeps only the
+    ' pressed row selected, Outlook's keeps the rows selected when the button went down).
+    Private Sub DragRows(sender As Object, e As ItemDragEventArgs)
+        If Pressed.Contains(CType(e.Item, ListViewItem)) Then Pressed.ForEach(Sub(Row) Row.Selected = True)
+        ItemList.DoDragDrop(String.Join(vbCrLf, ItemList.SelectedItems.Cast(Of ListViewItem).Select(Function(Row) Row.SubItems(2).Text)), DragDropEffects.Copy Or DragDropEffects.Move)
     End Sub
 
     ' The add-in's controls for one item or for several.

@@ -20,18 +20,18 @@ Public Class MailActionTests
         Screen = Start()
     End Sub
 
-    Private Sub SelectRow(Title As String)
+    Private Sub SelectRow(ParamArray Titles As String())
         Screen.dgvMsgData.ClearSelection()
-        Dim Row = Screen.dgvMsgData.Rows.Cast(Of DataGridViewRow).First(Function(r) r.Cells("mi_Title").Value.ToString = Title)
-        Screen.dgvMsgData.CurrentCell = Row.Cells("mi_Title")
-        Row.Selected = True
+        Dim Rows = Screen.dgvMsgData.Rows.Cast(Of DataGridViewRow).Where(Function(r) Titles.Contains(r.Cells("mi_Title").Value.ToString)).ToList
+        Screen.dgvMsgData.CurrentCell = Rows(0).Cells("mi_Title")
+        Rows.ForEach(Sub(r) r.Selected = True)
         Screen.dgvMsgData.Focus()
         Application.DoEvents()
     End Sub
 
     <Fact>
     Public Sub OpenOfAMissingFileOffersToRemoveItFromListAndIndex()
-        Mail.Index(Box, {Path.Combine(Box, "gone.msg"), "2026-12-02 10-00-00 0002", "Gone"})
+        Mail.Index(Box, {Path.Combine(Box, "gone.msg"), "2026-12-02 10-00-00 0002", "Gone"}, {Path.Combine(Box, "kept.msg"), "2026-12-01 10-00-00 0001", "Kept"})
         StartIn(Box)
         SelectRow("Gone")
 
@@ -40,7 +40,7 @@ Public Class MailActionTests
             Assert.Contains("File not found", A.Said.Single)
         End Using
 
-        Assert.Empty(Column(Screen, "mi_Title"))
+        Assert.Equal({"Kept"}, Column(Screen, "mi_Title"))
         Assert.DoesNotContain("gone.msg", Mail.ReadIndex(Box))
     End Sub
 
@@ -55,7 +55,7 @@ Public Class MailActionTests
 
         Using A As New Answers(DialogResult.OK)
             Handler(Screen, "tsmiCopyMails_Click")
-            Assert.StartsWith("1 Copied", A.Said.Single)
+            Assert.StartsWith("1 Copied selected", A.Said.Single)
         End Using
     End Sub
 
@@ -96,28 +96,32 @@ Public Class MailActionTests
     End Sub
 
     <Fact>
-    Public Sub MoveTakesTheFileWithItsPropertiesAndWritesItsXml()
+    Public Sub MoveTakesTheFilesWithTheirPropertiesAndWritesTheirXml()
         Mail.Msg(Box, "a.msg", "Invoice", "alice@example.org", "x")
+        Mail.Msg(Box, "b.msg", "Lunch", "bob@example.org", "y")
+        Mail.Msg(Box, "c.msg", "Holiday", "carol@example.org", "z")
         Dim Other = Mail.Folder("Other")
         Mail.MailToFileSetting("SaveXml", "True")
         StartIn(Box)
-        SelectRow("Invoice")
+        SelectRow("Invoice", "Lunch")
 
         Using A As New Answers(Other, DialogResult.OK, DialogResult.OK)
             Handler(Screen, "tsmiMove_Click")
         End Using
 
         Assert.False(File.Exists(Path.Combine(Box, "a.msg")))
-        Assert.Equal("Invoice", MsgLib.ReadSingleFile(Path.Combine(Other, "a.msg")).Title)
+        Assert.Equal("Lunch", MsgLib.ReadSingleFile(Path.Combine(Other, "b.msg")).Title)
         Assert.True(File.Exists(Path.Combine(Other, "a.m2fxml")))
-        Assert.Empty(Column(Screen, "mi_Title"))
+        Assert.Equal({"Holiday"}, Column(Screen, "mi_Title"))
     End Sub
 
     <Fact>
-    Public Sub DeleteAsksFirstThenRemovesTheFile()
+    Public Sub DeleteAsksFirstThenRemovesTheFiles()
         Mail.Msg(Box, "a.msg", "Invoice", "alice@example.org", "x")
+        Mail.Msg(Box, "b.msg", "Lunch", "bob@example.org", "y")
+        Mail.Msg(Box, "c.msg", "Holiday", "carol@example.org", "z")
         StartIn(Box)
-        SelectRow("Invoice")
+        SelectRow("Invoice", "Lunch")
 
         Using A As New Answers(DialogResult.No)
             Handler(Screen, "tsmiDelete_Click")
@@ -127,9 +131,10 @@ Public Class MailActionTests
         Screen.dgvMsgData.Focus()
         Using A As New Answers(DialogResult.Yes, DialogResult.OK)
             Handler(Screen, "tsmiDelete_Click")
+            Assert.EndsWith("'Recycle Bin'?", A.Said(0))
         End Using
-        Assert.False(File.Exists(Path.Combine(Box, "a.msg")))
-        Assert.Empty(Column(Screen, "mi_Title"))
+        Assert.False(File.Exists(Path.Combine(Box, "b.msg")))
+        Assert.Equal({"Holiday"}, Column(Screen, "mi_Title"))
     End Sub
 
     <Fact>

@@ -158,17 +158,21 @@ Public Class SearchTests
     End Sub
 
     <Fact>
-    Public Sub AboutShowsTheVersionAndTheCompany()
+    Public Sub AboutShowsTheVersionAndTheCompanyAndClosesTwice()
         Dim Shown As New List(Of String)
-        Using A As New Answers(New Action(Of Form)(Sub(f)
-                                                       Dim s = CType(f, FOSplashScreen)
-                                                       Shown.Add(s.lblVersion.Text)
-                                                       Shown.Add(s.lblCompany.Visible.ToString)
-                                                       Handler(s, "lblExit_Click")
-                                                   End Sub))
-            Handler(Screen, "AboutFileOpenToolStripMenuItem_Click")
-        End Using
+        For i = 1 To 2
+            Using A As New Answers(New Action(Of Form)(Sub(f)
+                                                           Dim s = CType(f, FOSplashScreen)
+                                                           Shown.Add(s.lblVersion.Text)
+                                                           Shown.Add(s.lblCompany.Visible.ToString)
+                                                           Handler(s, "lblExit_Click")
+                                                       End Sub))
+                Handler(Screen, "AboutFileOpenToolStripMenuItem_Click")
+            End Using
+            Assert.True(Screen.Enabled)
+        Next
 
+        Assert.Equal(4, Shown.Count)
         Assert.StartsWith("Version ", Shown(0))
         Assert.Equal("True", Shown(1))
     End Sub

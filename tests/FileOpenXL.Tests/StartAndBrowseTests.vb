@@ -149,12 +149,16 @@ Public Class StartAndBrowseTests
     End Sub
 
     <Fact>
-    Public Sub ExitKeepsWindowSizeAndColumnWidths()
+    Public Sub ExitKeepsWindowSizeColumnOrderAndWidths()
         Mail.Msg(Box, "a.msg", "Kept", "alice@example.org", "x")
         Mail.MailToFileSetting("DefaultDirectory1", Box)
         Dim Screen = Start()
+        Dim Order = Function() String.Join(",", Screen.dgvMsgData.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible).OrderBy(Function(c) c.DisplayIndex).Select(Function(c) c.Name))
         Screen.Size = New Drawing.Size(820, 610)
+        Screen.dgvMsgData.Columns("mi_Title").DisplayIndex = Screen.dgvMsgData.Columns.Count - 1
         Screen.dgvMsgData.Columns("mi_Title").Width = 333
+        Dim Moved = Order()
+        Assert.EndsWith(",mi_Title", Moved)
         Handler(Screen, "tsmiExit_Click")
         Assert.Contains("333", Registry.CurrentUser.OpenSubKey("Software\FileOpen\USER_SETTINGS").GetValue("ColWidth").ToString)
         Global.FileOpenXL.My.MyProject.Forms.MainScreen = Nothing
@@ -163,6 +167,7 @@ Public Class StartAndBrowseTests
 
         Assert.Equal(New Drawing.Size(820, 610), Screen.Size)
         Assert.Equal(333, Screen.dgvMsgData.Columns("mi_Title").Width)
+        Assert.Equal(Moved, Order())
         Assert.False(Screen.dgvMsgData.Columns("mi_MsgFile").Visible)
     End Sub
 End Class

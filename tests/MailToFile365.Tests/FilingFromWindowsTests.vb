@@ -11,48 +11,45 @@ Imports Microsoft.Office.Interop.Outlook
 Public Class FilingFromWindowsTests
     Inherits Filing
 
-    ' The add-in's wrapper of the one open mail window. Its NewInspector handler first logs the
-    ' caption of the window in front through user32, which is not here, and so drops the window;
-    ' the wrapper is made by the call behind it.
-    Private Function OpenWindow() As IInsp
-        AddInCode.RunNewInspector(Outlook.Inspectors(1), 0, 0, Nothing, False, False)
-        Return PublicValues.MainAddIn.GetOLActiveIInspectors(False).Single()
-    End Function
-
+    ' Opening the mail (NewInspector) gives its window the add-in's wrapper, whose button files it
+    ' with its attachment.
     <Fact>
     Public Sub TheOpenMailIsFiledFromItsWindow()
-        Dim Mail As Object = Deliver("Order 20")
+        Dim Mail As Object = Deliver("Order 20", "prices.txt")
         Mail.Display()
-        Dim Window As IInsp = OpenWindow()
+        Dim Window As IInsp = PublicValues.MainAddIn.GetOLActiveIInspectors(False).Single()
         ' As IInsp.InScreenButton_Click calls it behind the trial check.
-        Answering(SaveIn(Target), Sub() M2FMain.Mail2File(Window.InspectorHandle, Nothing, Window.CV_Item, Window.ParentEntryID, M2FMain.SendStatus.AlreadySent))
+        Answering(SaveIn(Target, Attachments:=True), Sub() M2FMain.Mail2File(Window.InspectorHandle, Nothing, Window.CV_Item, Window.ParentEntryID, M2FMain.SendStatus.AlreadySent))
         Assert.Equal("", String.Join(";", Shown))
-        Assert.Equal({"Order 20 [«piet@klant.nl][2024-05-02 09.30.00].msg"}, FiledFiles())
+        Assert.Equal({"Order 20 [A][«piet@klant.nl][2024-05-02 09.30.00].msg", "prices [«piet@klant.nl][2024-05-02 09.30.00].txt"}, FiledFiles())
     End Sub
 
-    ' The dialog is answered as the mail is sent; the sent mail goes to the temp folder
-    ' MailToFile_temp and is filed from there when it arrives (ItemAdd).
+    ' A mail written in the host's window is wrapped as it opens; at Send the dialog is answered
+    ' (as RunItemSend goes on behind its trial check) and the mail, sent into the temp folder
+    ' MailToFile_temp, is filed from there when it arrives (ItemAdd).
     <Fact>
     Public Sub ASentMailIsFiledWhereTheDialogSaidOnceItIsSent()
         LanReg.REG().ActionOnSend = True
-        Dim Mail As MailItem = CType(Outlook.CreateItem(OlItemType.olMailItem), MailItem)
-        Mail.To = "piet@klant.nl"
-        Mail.Subject = "Order 21"
-        Mail.Body = "Hello"
-        Mail.Display()
-        Dim Window As IInsp = OpenWindow()
-        Answering(SaveIn(Target),
-                  Sub()
-                      ' As RunItemSend goes on behind its trial check.
-                      UserPropsModule.delete_M2FInfo(Window.CV_Item)
-                      Window.CV_Item.NewMail = True
-                      M2FMain.Mail2File(0, Nothing, Window.CV_Item, Window.ParentEntryID, M2FMain.SendStatus.BackupSent)
-                      Assert.Empty(FiledFiles())
-                      Mail.Send()
-                  End Sub)
+        Dim Compose As OutlookHost.ComposeWindow = OutlookHost.ComposeWindow.Open(Outlook, Nothing)
+        Dim Window As IInsp = PublicValues.MainAddIn.GetOLActiveIInspectors(False).Single()
+        Compose.ToBox.Text = "piet@klant.nl"
+        Compose.SubjectBox.Text = "Order 21"
+        File.WriteAllText(Target & ".txt", "Prices")
+        Compose.Mail.Attachments.Add(Target & ".txt")
+        AddHandler Outlook.ItemSend,
+            Sub(Item As Object, ByRef Cancel As Boolean)
+                Window.CV_Item.MySubject = Item.Subject
+                UserPropsModule.delete_M2FInfo(Window.CV_Item)
+                Window.CV_Item.NewMail = True
+                M2FMain.Mail2File(0, Nothing, Window.CV_Item, Window.ParentEntryID, M2FMain.SendStatus.BackupSent)
+                Assert.Empty(FiledFiles())
+            End Sub
+        Answering(SaveIn(Target, Attachments:=True), AddressOf Compose.SendButton.PerformClick)
+        File.Delete(Target & ".txt")
         Assert.Equal("", String.Join(";", Shown))
-        Assert.Single(FiledFiles())
-        Assert.StartsWith("Order 21 [»piet@klant.nl]", FiledFiles()(0))
+        Assert.Equal(2, FiledFiles().Length)
+        Assert.StartsWith(Path.GetFileName(Target) & " [»piet@klant.nl]", FiledFiles()(0))
+        Assert.StartsWith("Order 21 [A][»piet@klant.nl]", FiledFiles()(1))
     End Sub
 
     Private Class RibbonButton
@@ -65,24 +62,28 @@ Public Class FilingFromWindowsTests
         Public ReadOnly Property Context As Object Implements IRibbonControl.Context
     End Class
 
-    ' The pad opens from its ribbon button; a mail dragged from the explorer onto it is filed
-    ' into the pad's folder.
+    ' The pad opens from its ribbon button; mail dragged from the explorer onto it is filed into
+    ' the pad's folder, but the Demo edition takes no more than 3 at a time.
     <Fact>
     Public Sub ThePadFilesTheExplorersSelectionIntoItsFolder()
-        Dim Mail As Object = Deliver("Order 22")
-        Explorer.AddToSelection(Mail)
+        Dim Mails As Object() = {Deliver("Order 22"), Deliver("Order 23"), Deliver("Order 24"), Deliver("Order 25")}
         Call New RibbonM2F().R_Action(New RibbonButton("M2F_Drop"))
         Dim Pad As frmDragDrop = InteropForms.frmDragNDrop
         Try
             Pad.cboSaveIn.Text = Target
             ' What Outlook drags is text; the pad files the selection.
-            Dim Drop As New DragEventArgs(New DataObject(DataFormats.StringFormat, "Order 22"), 0, 0, 0, DragDropEffects.All, DragDropEffects.All)
-            Answering(Nothing, Sub() GetType(Control).GetMethod("OnDragDrop", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Pad.lblDrop, {Drop}))
+            Dim Drop As New DragEventArgs(New DataObject(DataFormats.StringFormat, "Order"), 0, 0, 0, DragDropEffects.All, DragDropEffects.All)
+            For Each Selected In {Mails, Mails.Take(3).ToArray()}
+                Explorer.ClearSelection()
+                Array.ForEach(Selected, AddressOf Explorer.AddToSelection)
+                Answering(Nothing, Sub() GetType(Control).GetMethod("OnDragDrop", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Pad.lblDrop, {Drop}))
+                If Selected Is Mails Then Assert.Empty(FiledFiles())
+            Next
         Finally
             Pad.Close()
         End Try
-        Assert.Equal("", String.Join(";", Shown))
-        Assert.Equal({"Order 22 [«piet@klant.nl][2024-05-02 09.30.00].msg"}, FiledFiles())
+        Assert.Equal({"MailToFileXL"}, Shown)
+        Assert.Equal({"Order 22", "Order 23", "Order 24"}, FiledFiles().Select(Function(F) F.Substring(0, 8)))
     End Sub
 
     ' With the database register on, the filed mail gets a record that points at its file.

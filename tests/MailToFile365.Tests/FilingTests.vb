@@ -61,9 +61,9 @@ Public MustInherit Class Filing
         AddHandler Act.Tick, Sub()
                                  Dim Others As Boolean = False
                                  For Each Open As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form).ToList()
-                                     ' The dialog, the pad, the status screen and the host's own windows (an open mail) stay.
+                                     ' The dialog, the pad, the status screen and the host's own windows (a mail open or written) stay.
                                      If Not Open.Visible OrElse TypeOf Open Is clsInteractor OrElse TypeOf Open Is frmDragDrop OrElse TypeOf Open Is clsStatusScreen OrElse
-                                         Outlook.Inspectors.Cast(Of InspectorClass).Any(Function(I) I.Form Is Open) Then Continue For
+                                         TypeOf Open Is OutlookHost.ComposeWindow OrElse Outlook.Inspectors.Cast(Of InspectorClass).Any(Function(I) I.Form Is Open) Then Continue For
                                      Others = True
                                      If TypeOf Open Is clsInfoScreen Then Open.Close() : Continue For
                                      Shown.Add(Open.Text)
@@ -197,11 +197,16 @@ Public Class FilingTests
         Assert.Equal("Prices", Deleted.Items(1).Subject)
     End Sub
 
+    ' Several selected mails are filed in one go, but the Demo edition refuses more than 3.
     <Fact>
-    Public Sub TwoSelectedMailsAreFiledInOneGo()
-        FileSelection(SaveIn(Target), Deliver("Order 8"), Deliver("Prices"))
-        Assert.Equal("", String.Join(";", Shown))
-        Assert.Equal({"Order 8 [«piet@klant.nl][2024-05-02 09.30.00].msg", "Prices [«piet@klant.nl][2024-05-02 09.30.00].msg"}, FiledFiles())
+    Public Sub UpToThreeSelectedMailsAreFiledInOneGo()
+        Dim Mails As Object() = {Deliver("Order 8"), Deliver("Prices"), Deliver("Quote"), Deliver("Terms")}
+        FileSelection(SaveIn(Target), Mails)
+        Assert.Equal({"MailToFileXL"}, Shown)
+        Assert.Empty(FiledFiles())
+        FileSelection(SaveIn(Target), Mails.Take(3).ToArray())
+        Assert.Equal({"MailToFileXL"}, Shown)
+        Assert.Equal({"Order 8 [«piet@klant.nl][2024-05-02 09.30.00].msg", "Prices [«piet@klant.nl][2024-05-02 09.30.00].msg", "Quote [«piet@klant.nl][2024-05-02 09.30.00].msg"}, FiledFiles())
     End Sub
 
     ' The simple save (configuration "SaveAs") asks with a plain file dialog; the name chosen there

@@ -1,3 +1,4 @@
+Imports System.Drawing
 Imports System.IO
 Imports System.Windows.Forms
 Imports MailToFile365
@@ -14,12 +15,14 @@ Public Class StartTests
     Private ReadOnly StoreFolder As String = Path.Combine(Path.GetTempPath(), "m2f-host-" & Guid.NewGuid.ToString("N"))
     Private ReadOnly MadeCurVer As Boolean
     Private ReadOnly HadOfficeKey As Boolean
-    Private ReadOnly TempFolder As String = Path.Combine(Path.GetTempPath(), "mailtofile.tmp")
+    ' %temp% in the test run's own home, as the ribbon tests keep it.
+    Private ReadOnly TempFolder As String = Path.Combine(MyDocuments, "Temp", "mailtofile.tmp")
     Private ReadOnly HadTempFolder As Boolean = Directory.Exists(TempFolder)
     Private ReadOnly Host As AddInHost
     Private ReadOnly Window As ExplorerWindow
 
     Public Sub New()
+        Environment.SetEnvironmentVariable("temp", Path.Combine(MyDocuments, "Temp"))
         Registry.CurrentUser.CreateSubKey("Software\MailToFile\SETTINGS").SetValue("ActieBijSend", "True")
         Directory.CreateDirectory(Path.Combine(StoreFolder, "Inbox"))
         File.WriteAllText(Path.Combine(StoreFolder, "Inbox", "offer.eml"),
@@ -40,6 +43,30 @@ Public Class StartTests
         Assert.Same(Host.Outlook.Explorers(1), PublicValues.MainAddIn.OLActiveIExplorers.Single().ThisExplorer)
         Dim Shown = Window.Ribbon.Items.Cast(Of ToolStripItem).Where(Function(I) I.Available AndAlso Not TypeOf I Is ToolStripSeparator)
         Assert.Equal({"New mail", "&MailToFile", "FileOpen", "Drag && Drop", "More", "FileOpen"}, Shown.Select(Function(I) I.Text))
+    End Sub
+
+    ' Rows selected in the list and dragged with the mouse onto the pad (opened from its button)
+    ' are filed into the pad's folder.
+    <Fact>
+    Public Sub SelectedRowsDraggedOntoThePadAreFiled()
+        Dim Target As String = StoreFolder & "-filed"
+        Directory.CreateDirectory(Target)
+        File.WriteAllText(Target & ".eml", File.ReadAllText(Path.Combine(StoreFolder, "Inbox", "offer.eml")).Replace("Offer 12", "Offer 13"))
+        Host.Outlook.DeliverMail(Target & ".eml")
+        Window.Ribbon.Items.Cast(Of ToolStripItem).Single(Function(I) I.Text = "Drag && Drop").PerformClick()
+        Dim Pad As frmDragDrop = InteropForms.frmDragNDrop
+        Try
+            Pad.cboSaveIn.Text = Target
+            Window.ItemList.Items(0).Selected = True
+            Window.ItemList.Items(1).Selected = True
+            Dim Row As Rectangle = Window.ItemList.Items(1).SubItems(2).Bounds
+            Pointer.Drag(Window.ItemList.PointToScreen(New Point(Row.Left + 10, Row.Top + Row.Height \ 2)), Pad.lblDrop.PointToScreen(New Point(Pad.lblDrop.Width \ 2, Pad.lblDrop.Height \ 2)))
+            Assert.Equal({"Offer 12", "Offer 13"}, Directory.GetFiles(Target).Select(Function(F) Path.GetFileName(F).Substring(0, 8)).OrderBy(Function(F) F))
+        Finally
+            Pad.Close()
+            Directory.Delete(Target, True)
+            File.Delete(Target & ".eml")
+        End Try
     End Sub
 
     <Fact>

@@ -291,7 +291,7 @@ Namespace My.Resources
         End Property
         
         '''<summary>
-        '''  Looks up a localized string similar to  file(s). Are you sure that you want to send these to the &apos;Recycle Bin&apos;?.
+        '''  Looks up a localized string similar to  file(s). Are you sure that you want to send these to the &apos;Recycle Bin&apos;.
         '''</summary>
         Friend ReadOnly Property DeleteFiles2() As String
             Get
@@ -455,7 +455,7 @@ Namespace My.Resources
         End Property
         
         '''<summary>
-        '''  Looks up a localized string similar to Copied {0} selected file(s) to the Clipboard..
+        '''  Looks up a localized string similar to Copied selected file(s) to the Clipboard..
         '''</summary>
         Friend ReadOnly Property FilesCopiedToClipboard() As String
             Get
