@@ -536,7 +536,7 @@ Public Class clsOptions
     Private Sub txtDatePrefix_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles txtDatePrefix.Validating
         ' Cancelling keeps the focus in the prefix box until the prefix passes CheckPrefix. When
         ' m_AllowMsg is False, no message explains why.
-        If Not CheckPrefix() Then e.Cancel = True
+        If txtDatePrefix.Enabled AndAlso Not CheckPrefix() Then e.Cancel = True
     End Sub
 
     Private Sub cboDateFirst_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboDateFirst.SelectedIndexChanged

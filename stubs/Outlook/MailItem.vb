@@ -425,6 +425,7 @@ Public MustInherit Class ItemBase
             Mail.Importance = CType(MyImportance, MsgKit.Enums.MessageImportance)
             If SentOn <> NoDate Then Mail.SentOn = SentOn.ToUniversalTime()
             If ReceivedTime <> NoDate Then Mail.ReceivedOn = ReceivedTime.ToUniversalTime()
+            If ReceivedByName <> "" Then Mail.Receiving = New MsgKit.Receiving(ReceivedByName, ReceivedByName)
             If TransportHeaders <> "" Then Mail.TransportMessageHeadersText = TransportHeaders
             For Each Att In MyAttachments.List
                 Mail.Attachments.Add(New MemoryStream(Att.Data), Att.FileName, -1, Att.ContentId <> "", Att.ContentId)
@@ -541,6 +542,9 @@ Public MustInherit Class ItemBase
         Dim Item As ItemBase
         If String.Equals(Path.GetExtension(MailFile), ".eml", StringComparison.OrdinalIgnoreCase) Then
             Item = LoadEml(App, MailFile)
+            ' Mail as it came in, received by the store's account; not so in (or below) the folders
+            ' of the account's own mail.
+            If Folder IsNot Nothing AndAlso Not {"Sent Items", "Outbox", "Drafts"}.Contains(Folder.RelativePath.Split("\"c)(0)) Then Item.ReceivedByName = CType(Folder.Store, StoreClass).SmtpAddress
         Else
             Item = LoadMsg(App, MailFile)
         End If
@@ -578,7 +582,7 @@ Public MustInherit Class ItemBase
                 Item.SenderEmailAddress = If(Msg.Sender.Email, "")
             End If
             If Msg.SenderRepresenting IsNot Nothing Then Item.SentOnBehalfOfName = If(Msg.SenderRepresenting.DisplayName, "")
-            If Msg.ReceivedBy IsNot Nothing Then Item.ReceivedByName = If(Msg.ReceivedBy.DisplayName, "")
+            If Msg.ReceivedBy IsNot Nothing Then Item.ReceivedByName = If(String.IsNullOrEmpty(Msg.ReceivedBy.DisplayName), If(Msg.ReceivedBy.Email, ""), Msg.ReceivedBy.DisplayName)
             If Msg.SentOn.HasValue Then
                 Item.SentOn = Msg.SentOn.Value.LocalDateTime
                 Item.Sent = True

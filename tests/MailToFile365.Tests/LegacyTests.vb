@@ -3,7 +3,7 @@ Imports MailToFile365
 Imports Microsoft.Office.Interop.Outlook
 
 ' M7: Legacy takes in mail filed earlier (.msg files in a Windows folder, subfolders included) and
-' gives each the name filing gives it.
+' gives each the name filing gives it: received mail after its sender, sent mail after its recipient.
 Public Class LegacyTests
     Inherits FromTheRibbon
 
@@ -18,6 +18,7 @@ Public Class LegacyTests
     Public Sub EarlierFiledMailGetsTheNameFilingGives()
         Directory.CreateDirectory(Path.Combine(Filed, "Klant"))
         Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderInbox).Items(1).SaveAs(Path.Combine(Filed, "Klant", "Offer 12.msg"), OlSaveAsType.olMSG)
+        Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderSentMail).Items(1).SaveAs(Path.Combine(Filed, "old-2.msg"), OlSaveAsType.olMSG)
 
         ' A new status screen: one older than a second brings itself to the front through user32,
         ' which isn't there under Mono, and Legacy then leaves the folder (see README).
@@ -30,7 +31,9 @@ Public Class LegacyTests
                                     Form.btnOK.PerformClick()
                                 End Sub))
         Assert.Equal("", String.Join(" | ", Unexpected))
-        Assert.Equal({"Offer 12 [»Me][2024-05-01 10.00.00].msg"},
+        ' Received mail is named after its sender, sent mail after its recipient.
+        Assert.Equal({"Offer 12 [«piet@klant.nl][2024-05-01 10.00.00].msg"},
                      Directory.GetFiles(Path.Combine(Filed, "Klant")).Select(Function(F) Path.GetFileName(F)))
+        Assert.Equal({"old-2 [»Piet Jansen][2024-05-01 10.00.00].msg"}, Directory.GetFiles(Filed).Select(Function(F) Path.GetFileName(F)))
     End Sub
 End Class

@@ -1,3 +1,4 @@
+Imports System.Windows.Forms
 Imports MailToFile365
 
 ' M9 from the ribbon: the Options screen shows the settings, and what is chosen there is what it
@@ -30,5 +31,24 @@ Public Class RibbonOptionsJobTests
                                  End Sub))
         Assert.Equal("", String.Join(" | ", Unexpected))
         Assert.Equal("2 yyyy-MM-dd", Shown)
+    End Sub
+
+    ' Clicked with the mouse, Cancel closes a fresh screen, and so does OK once filing on send is
+    ' switched on: the date prefix, disabled there, is not checked.
+    <Fact>
+    Public Sub CancelOrOKClickedOnAFreshScreenCloseIt()
+        For Each OnSend In {False, True}
+            Click("M2F_Options",
+                  Use(Of clsOptions)(Sub(Screen)
+                                         If OnSend Then Screen.cboActionOnSend.SelectedIndex = 0
+                                         ' A refused check would keep the screen open for good.
+                                         AddHandler Screen.FormClosing, Sub(sender, e) e.Cancel = False
+                                         Dim Pressed As Button = If(OnSend, Screen.btnOK, Screen.btnCancel)
+                                         Dim Middle As New Drawing.Point(Pressed.Width \ 2, Pressed.Height \ 2)
+                                         Pointer.Drag(Pressed.PointToScreen(Middle), Pressed.PointToScreen(Middle))
+                                     End Sub))
+        Next
+        Assert.Equal("", String.Join(" | ", Unexpected))
+        Assert.True(LanReg.REG().ActionOnSend)
     End Sub
 End Class
