@@ -96,7 +96,7 @@ Public Class clsArchiveRule
 #Region " Events"
     Private Sub btnOutlookFolder_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOutlookFolder.Click
         Try
-            Dim Folder As Microsoft.Office.Interop.Outlook.MAPIFolder = clsManyToFile.PickOutlookFolder(Me, lblOutlookFolder.Text.TrimEnd(":"c))
+            Dim Folder As Microsoft.Office.Interop.Outlook.MAPIFolder = FolderManipulation.getMAPI().PickFolder()
             ' A cancel keeps the folder chosen before.
             If Folder IsNot Nothing Then txtOutlookFolder.Text = Folder.FolderPath
         Catch ex As Exception

@@ -1,4 +1,3 @@
-Imports System.Drawing
 Imports System.Globalization
 Imports System.Windows.Forms
 
@@ -291,7 +290,7 @@ Public Class clsManyToFile
 #Region " Events"
     Private Sub btnOutlookFolder_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOutlookFolder.Click
         Try
-            Dim Folder As Microsoft.Office.Interop.Outlook.MAPIFolder = PickOutlookFolder(Me, btnOutlookFolder.Text.Replace("&", ""))
+            Dim Folder As Microsoft.Office.Interop.Outlook.MAPIFolder = FolderManipulation.getMAPI().PickFolder()
             ' A cancel keeps the folder chosen before.
             If Folder Is Nothing Then Exit Sub
             m_PickedFolderInfo = Folder.Name & ";" & Folder.FolderPath & ";" & Folder.EntryID
@@ -360,60 +359,6 @@ Public Class clsManyToFile
     Private Sub SetDate(ByVal Picker As DateTimePicker, ByVal yyyyMMdd As String)
         Dim PickedDay As Date
         If Date.TryParseExact(yyyyMMdd, "yyyyMMdd", CultureInfo.InvariantCulture, DateTimeStyles.None, PickedDay) Then Picker.Value = PickedDay
-    End Sub
-
-    ''' <summary>
-    ''' Shows the folders of all Outlook stores in a tree and returns the folder chosen, or Nothing
-    ''' on cancel. Subfolders are read when their node is first expanded.
-    ''' </summary>
-    Friend Shared Function PickOutlookFolder(ByVal Owner As IWin32Window, ByVal Title As String) As Microsoft.Office.Interop.Outlook.MAPIFolder
-        Using frmPick As New Form, tvFolders As New TreeView, btnPickOK As New Button, btnPickCancel As New Button
-            frmPick.Text = " " & Title
-            frmPick.ClientSize = New Size(344, 400)
-            frmPick.MinimizeBox = False
-            frmPick.ShowInTaskbar = False
-            frmPick.StartPosition = FormStartPosition.CenterParent
-            tvFolders.SetBounds(12, 12, 320, 343)
-            tvFolders.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
-            tvFolders.HideSelection = False
-            btnPickOK.SetBounds(176, 365, 75, 23)
-            btnPickOK.Text = "OK"
-            btnPickOK.DialogResult = DialogResult.OK
-            btnPickCancel.SetBounds(257, 365, 75, 23)
-            btnPickCancel.Text = "Cancel"
-            btnPickCancel.DialogResult = DialogResult.Cancel
-            btnPickOK.Anchor = AnchorStyles.Bottom Or AnchorStyles.Right
-            btnPickCancel.Anchor = AnchorStyles.Bottom Or AnchorStyles.Right
-            frmPick.Controls.AddRange(New Control() {tvFolders, btnPickOK, btnPickCancel})
-            frmPick.AcceptButton = btnPickOK
-            frmPick.CancelButton = btnPickCancel
-
-            Dim Picked As Microsoft.Office.Interop.Outlook.MAPIFolder = Nothing
-            AddFolderNodes(tvFolders.Nodes, FolderManipulation.getMAPI().Folders)
-            ' The folder is kept at each selection, as the tree may drop its selection on closing.
-            AddHandler tvFolders.AfterSelect, Sub(s As Object, ev As TreeViewEventArgs) Picked = CType(ev.Node.Tag, Microsoft.Office.Interop.Outlook.MAPIFolder)
-            AddHandler tvFolders.BeforeExpand,
-                Sub(s As Object, ev As TreeViewCancelEventArgs)
-                    ' The placeholder child has no Tag.
-                    If ev.Node.Nodes.Count = 1 AndAlso ev.Node.Nodes(0).Tag Is Nothing Then
-                        ev.Node.Nodes.Clear()
-                        AddFolderNodes(ev.Node.Nodes, CType(ev.Node.Tag, Microsoft.Office.Interop.Outlook.MAPIFolder).Folders)
-                    End If
-                End Sub
-            AddHandler tvFolders.NodeMouseDoubleClick, Sub(s As Object, ev As TreeNodeMouseClickEventArgs) frmPick.DialogResult = DialogResult.OK
-
-            If frmPick.ShowDialog(Owner) = DialogResult.OK Then Return Picked
-        End Using
-        Return Nothing
-    End Function
-
-    Private Shared Sub AddFolderNodes(ByVal Nodes As TreeNodeCollection, ByVal Folders As Microsoft.Office.Interop.Outlook.Folders)
-        For Each Folder As Microsoft.Office.Interop.Outlook.MAPIFolder In Folders
-            Dim Node As TreeNode = Nodes.Add(Folder.Name)
-            Node.Tag = Folder
-            ' A placeholder child lets the node be expanded before its subfolders are read.
-            If Folder.Folders.Count > 0 Then Node.Nodes.Add("")
-        Next
     End Sub
 #End Region
 End Class

@@ -65,17 +65,11 @@ Public Interface Recordset
     ReadOnly Property EOF As Boolean
     ReadOnly Property Fields As Fields
     ReadOnly Property RecordCount As Integer
-    Property Bookmark As Object
-    ReadOnly Property LastModified As Object
     Sub Edit()
     Sub AddNew()
     Sub Update(Optional UpdateType As Integer = 1, Optional Force As Boolean = False)
-    Sub CancelUpdate(Optional UpdateType As Integer = 1)
     Sub Delete()
-    Sub MoveFirst()
     Sub MoveLast(Optional Options As Integer = 0)
-    Sub MoveNext()
-    Sub MovePrevious()
     Sub Close()
 End Interface
 
@@ -92,7 +86,6 @@ Public Class RecordsetClass
     ' The row being edited or added; Nothing outside Edit/AddNew.
     Friend Pending As DataRow
     Private PendingIsNew As Boolean
-    Private LastRow As DataRow
 
     Friend Sub New(Db As DatabaseClass, Sql As String)
         Me.Db = Db
@@ -143,24 +136,6 @@ Public Class RecordsetClass
             If Pending IsNot Nothing Then Return Pending
             If EOF OrElse BOF Then Throw New COMException("No current record.", &H800A0BCD)
             Return Table.Rows(Position)
-        End Get
-    End Property
-
-    ' A bookmark is the row itself.
-    Public Property Bookmark As Object Implements Recordset.Bookmark
-        Get
-            Return CurrentRow
-        End Get
-        Set(value As Object)
-            Position = Table.Rows.IndexOf(CType(value, DataRow))
-        End Set
-    End Property
-
-    ' The row last changed or added by Update.
-    Public ReadOnly Property LastModified As Object Implements Recordset.LastModified
-        Get
-            If LastRow Is Nothing Then Throw New COMException("No current record.", &H800A0BCD)
-            Return LastRow
         End Get
     End Property
 
@@ -216,16 +191,10 @@ Public Class RecordsetClass
                 End Using
             End If
             Table.Rows.Add(Pending)
-            LastRow = Pending
         Else
             Table.Rows(Position).ItemArray = Pending.ItemArray
-            LastRow = Table.Rows(Position)
         End If
         Table.AcceptChanges()
-        Pending = Nothing
-    End Sub
-
-    Public Sub CancelUpdate(Optional UpdateType As Integer = 1) Implements Recordset.CancelUpdate
         Pending = Nothing
     End Sub
 
@@ -241,20 +210,8 @@ Public Class RecordsetClass
         Table.Rows.Remove(Old)
     End Sub
 
-    Public Sub MoveFirst() Implements Recordset.MoveFirst
-        Position = 0
-    End Sub
-
     Public Sub MoveLast(Optional Options As Integer = 0) Implements Recordset.MoveLast
         Position = Table.Rows.Count - 1
-    End Sub
-
-    Public Sub MoveNext() Implements Recordset.MoveNext
-        Position = Math.Min(Position + 1, Table.Rows.Count)
-    End Sub
-
-    Public Sub MovePrevious() Implements Recordset.MovePrevious
-        Position = Math.Max(Position - 1, -1)
     End Sub
 
     Public Sub Close() Implements Recordset.Close
@@ -348,7 +305,7 @@ Public Class FieldClass
             Return Owner.CurrentRow(Column)
         End Get
         Set(value As Object)
-            If Owner.Pending Is Nothing Then Throw New COMException("Update or CancelUpdate without AddNew or Edit.", &H800A0C4A)
+            If Owner.Pending Is Nothing Then Throw New COMException("Update without AddNew or Edit.", &H800A0C4A)
             If value Is Nothing OrElse TypeOf value Is DBNull Then
                 Owner.Pending(Column) = DBNull.Value
                 Return

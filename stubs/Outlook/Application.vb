@@ -5,7 +5,7 @@
 ' (each subfolder an Outlook folder, each .msg/.eml file an item) and drives it through Outlook's
 ' own members: Session.Logon raises MAPILogonComplete, Explorers.Add raises NewExplorer,
 ' Inspectors.Add (or MailItem.Display) raises NewInspector, MailItem.Send raises ItemSend, and
-' DeliverMail brings a new mail into the Inbox (ItemAdd, NewMailEx).
+' DeliverMail brings a new mail into the Inbox (ItemAdd).
 Imports System.Runtime.InteropServices
 
 Public Enum OlItemType
@@ -43,7 +43,6 @@ End Interface
 
 Public Interface ApplicationEvents_11_Event
     Event ItemSend(Item As Object, ByRef Cancel As Boolean)
-    Event NewMailEx(EntryIDCollection As String)
     Event MAPILogonComplete()
     Event Quit()
 End Interface
@@ -82,7 +81,6 @@ Public Class ApplicationClass
     Public Shared Property Running As ApplicationClass
 
     Public Event ItemSend(Item As Object, ByRef Cancel As Boolean) Implements ApplicationEvents_11_Event.ItemSend
-    Public Event NewMailEx(EntryIDCollection As String) Implements ApplicationEvents_11_Event.NewMailEx
     Public Event MAPILogonComplete() Implements ApplicationEvents_11_Event.MAPILogonComplete
     Public Event ApplicationQuit() Implements ApplicationEvents_11_Event.Quit
 
@@ -172,12 +170,10 @@ Public Class ApplicationClass
     End Sub
 
     ' Host side: a new mail arrives. The file is copied into the Inbox of the first store, which
-    ' raises ItemAdd there, then NewMailEx with its EntryID.
+    ' raises ItemAdd there.
     Public Function DeliverMail(MailFile As String) As Object
         Dim Inbox = CType(MySession.GetDefaultFolder(OlDefaultFolders.olFolderInbox), FolderClass)
-        Dim Item = Inbox.AddFile(MailFile)
-        RaiseEvent NewMailEx(Item.EntryID)
-        Return Item
+        Return Inbox.AddFile(MailFile)
     End Function
 
     Friend Sub OnLogonComplete()

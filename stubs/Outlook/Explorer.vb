@@ -1,7 +1,7 @@
 ' Stand-in for Outlook's windows (Microsoft.Office.Interop.Outlook): explorers (a folder's item
 ' list, drawn by the host program) and inspectors (one item, shown here in a plain read-only
 ' window). Explorers.Add raises NewExplorer, Inspectors.Add raises NewInspector; the windows raise
-' Activate, Close, FolderSwitch and SelectionChange.
+' Activate, Close and FolderSwitch.
 
 Public Enum OlInspectorClose
     olSave = 0
@@ -30,8 +30,6 @@ Public Interface Explorer
     Shadows Event Activate()
     Shadows Event Close()
     Event FolderSwitch()
-    Event SelectionChange()
-    Event ViewSwitch()
 End Interface
 
 Public Class ExplorerClass
@@ -50,8 +48,6 @@ Public Class ExplorerClass
     Public Event ExplorerActivate() Implements Explorer.Activate
     Public Event ExplorerClose() Implements Explorer.Close
     Public Event FolderSwitch() Implements Explorer.FolderSwitch
-    Public Event SelectionChange() Implements Explorer.SelectionChange
-    Public Event ViewSwitch() Implements Explorer.ViewSwitch
 
     ' The view of the current folder.
     Public ReadOnly Property CurrentView As Object
@@ -59,10 +55,6 @@ Public Class ExplorerClass
             Return CType(Folder, FolderClass).CurrentView
         End Get
     End Property
-
-    Friend Sub OnViewSwitch()
-        RaiseEvent ViewSwitch()
-    End Sub
 
     Public ReadOnly Property Application As Application Implements _Explorer.Application
         Get
@@ -97,7 +89,6 @@ Public Class ExplorerClass
             Folder = value
             Selected.Clear()
             RaiseEvent FolderSwitch()
-            RaiseEvent SelectionChange()
         End Set
     End Property
 
@@ -129,17 +120,14 @@ Public Class ExplorerClass
     Public Sub AddToSelection(Item As Object) Implements _Explorer.AddToSelection
         If Selected.Contains(Item) Then Return
         Selected.Add(Item)
-        RaiseEvent SelectionChange()
     End Sub
 
     Public Sub RemoveFromSelection(Item As Object) Implements _Explorer.RemoveFromSelection
-        If Selected.Remove(Item) Then RaiseEvent SelectionChange()
+        Selected.Remove(Item)
     End Sub
 
     Public Sub ClearSelection() Implements _Explorer.ClearSelection
-        If Selected.Count = 0 Then Return
         Selected.Clear()
-        RaiseEvent SelectionChange()
     End Sub
 End Class
 

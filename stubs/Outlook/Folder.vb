@@ -15,7 +15,6 @@ Public Interface MAPIFolder
     ReadOnly Property Parent As Object
     ReadOnly Property Store As Store
     ReadOnly Property StoreID As String
-    ReadOnly Property UnReadItemCount As Integer
 End Interface
 
 Public Interface Folder
@@ -131,12 +130,6 @@ Public Class FolderClass
     Public ReadOnly Property StoreID As String Implements MAPIFolder.StoreID
         Get
             Return MyStore.StoreID
-        End Get
-    End Property
-
-    Public ReadOnly Property UnReadItemCount As Integer Implements MAPIFolder.UnReadItemCount
-        Get
-            Return ItemList.Where(Function(I) I.UnRead).Count()
         End Get
     End Property
 
@@ -351,9 +344,6 @@ Public Interface Items
     Default ReadOnly Property Item(Index As Object) As Object
     Function Restrict(Filter As String) As Items
     Sub Sort([Property] As String, Optional Descending As Object = Nothing)
-    Function GetFirst() As Object
-    Function GetNext() As Object
-    Function GetLast() As Object
     Event ItemAdd(Item As Object)
     Event ItemChange(Item As Object)
     Event ItemRemove()
@@ -366,7 +356,6 @@ Public Class ItemsClass
     Private ReadOnly Filter As Func(Of ItemBase, Boolean)
     Private SortProperty As String
     Private SortDescending As Boolean
-    Private Position As Integer
 
     Friend Sub New(Folder As FolderClass, Filter As Func(Of ItemBase, Boolean))
         Me.Folder = Folder
@@ -431,24 +420,6 @@ Public Class ItemsClass
         SortProperty = [Property].Trim().Trim("["c, "]"c)
         SortDescending = Descending IsNot Nothing AndAlso CBool(Descending)
     End Sub
-
-    Public Function GetFirst() As Object Implements Items.GetFirst
-        Position = 0
-        Return GetNext()
-    End Function
-
-    Public Function GetNext() As Object Implements Items.GetNext
-        Dim List = Current()
-        Position += 1
-        If Position > List.Count Then Return Nothing
-        Return List(Position - 1)
-    End Function
-
-    Public Function GetLast() As Object Implements Items.GetLast
-        Dim List = Current()
-        Position = List.Count
-        Return If(List.Count = 0, Nothing, List(List.Count - 1))
-    End Function
 
     ' Enumerates a copy, so items may be moved or deleted meanwhile.
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator

@@ -29,7 +29,6 @@ End Enum
 Public Interface ItemCommon
     ReadOnly Property Application As Application
     ReadOnly Property [Class] As OlObjectClass
-    ReadOnly Property MessageClass As String
     ReadOnly Property Attachments As Attachments
     Property Body As String
     ReadOnly Property ConversationIndex As String
@@ -38,7 +37,6 @@ Public Interface ItemCommon
     ReadOnly Property EntryID As String
     Property Importance As OlImportance
     ReadOnly Property ItemProperties As ItemProperties
-    ReadOnly Property LastModificationTime As Date
     ReadOnly Property Parent As Object
     ReadOnly Property PropertyAccessor As PropertyAccessor
     ReadOnly Property Saved As Boolean
@@ -119,7 +117,6 @@ Public MustInherit Class ItemBase
         MyRecipients = New RecipientsClass(Me)
         MyAttachments = New AttachmentsClass(Me)
         CreationTime = Date.Now
-        LastModificationTime = CreationTime
     End Sub
 
     Friend Sub Touch()
@@ -139,7 +136,8 @@ Public MustInherit Class ItemBase
         End Get
     End Property
 
-    Public ReadOnly Property MessageClass As String Implements ItemCommon.MessageClass
+    ' The item's kind as MAPI names it (PR_MESSAGE_CLASS).
+    Friend ReadOnly Property MessageClass As String
 
     Public ReadOnly Property Attachments As Attachments Implements ItemCommon.Attachments
         Get
@@ -182,7 +180,6 @@ Public MustInherit Class ItemBase
     Public Property ConversationTopic As String = "" Implements ItemCommon.ConversationTopic
     Public Property ConversationID As String = ""
     Public Property CreationTime As Date Implements ItemCommon.CreationTime
-    Public Property LastModificationTime As Date Implements ItemCommon.LastModificationTime
 
     ' "" until the item is saved in a folder; drawn from its file's place in the store.
     Public ReadOnly Property EntryID As String Implements ItemCommon.EntryID
@@ -394,7 +391,6 @@ Public MustInherit Class ItemBase
 
     ' Writes the item's file in its folder's directory (none for a store in memory).
     Private Sub WriteFile()
-        LastModificationTime = Date.Now
         If ParentFolder.Dir Is Nothing Then
             Dirty = False
             Return
@@ -551,7 +547,6 @@ Public MustInherit Class ItemBase
         Item.ParentFolder = Folder
         Item.FilePath = MailFile
         Item.CreationTime = File.GetCreationTime(MailFile)
-        Item.LastModificationTime = File.GetLastWriteTime(MailFile)
         Item.Dirty = False
         Item.Saved = True
         Return Item

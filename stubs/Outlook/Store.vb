@@ -32,6 +32,7 @@ Public Interface _NameSpace
     Function GetItemFromID(EntryIDItem As String, Optional EntryIDStore As Object = Nothing) As Object
     Function GetStoreFromID(ID As String) As Store
     Function CompareEntryIDs(FirstEntryID As String, SecondEntryID As String) As Boolean
+    Function PickFolder() As MAPIFolder
 End Interface
 
 Public Interface [NameSpace]
@@ -154,6 +155,34 @@ Public Class NameSpaceClass
         Return String.Equals(FirstEntryID, SecondEntryID, StringComparison.OrdinalIgnoreCase)
     End Function
 
+    ' Outlook's own folder dialog, plain: the stores' folders as a tree; the folder chosen, or
+    ' Nothing when cancelled.
+    Public Function PickFolder() As MAPIFolder Implements _NameSpace.PickFolder
+        Using Dialog As New Form With {.Text = "Select Folder", .ClientSize = New Drawing.Size(344, 400), .MinimizeBox = False, .ShowInTaskbar = False, .StartPosition = FormStartPosition.CenterParent},
+              Tree As New TreeView With {.Dock = DockStyle.Fill, .HideSelection = False},
+              OK As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom},
+              Cancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .Dock = DockStyle.Bottom}
+            Dialog.Controls.AddRange({Tree, OK, Cancel})
+            Dialog.AcceptButton = OK
+            Dialog.CancelButton = Cancel
+            Dim AddNodes As Action(Of TreeNodeCollection, IEnumerable(Of FolderClass)) = Nothing
+            AddNodes = Sub(Nodes, Folders)
+                           For Each Folder In Folders
+                               Dim Node = Nodes.Add(Folder.Name)
+                               Node.Tag = Folder
+                               AddNodes(Node.Nodes, Folder.SubFolders)
+                           Next
+                       End Sub
+            AddNodes(Tree.Nodes, StoreList.Select(Function(S) S.Root))
+            ' The folder is kept at each selection, as the tree may drop its selection on closing.
+            Dim Picked As MAPIFolder = Nothing
+            AddHandler Tree.AfterSelect, Sub(s, e) Picked = CType(e.Node.Tag, MAPIFolder)
+            AddHandler Tree.NodeMouseDoubleClick, Sub() Dialog.DialogResult = DialogResult.OK
+            If Dialog.ShowDialog() = DialogResult.OK Then Return Picked
+        End Using
+        Return Nothing
+    End Function
+
     Friend ReadOnly Property AllStores As List(Of StoreClass)
         Get
             Return StoreList
@@ -172,7 +201,6 @@ Public Interface Store
     ReadOnly Property DisplayName As String
     ReadOnly Property StoreID As String
     ReadOnly Property FilePath As String
-    ReadOnly Property IsDataFileStore As Boolean
     Function GetRootFolder() As MAPIFolder
     Function GetDefaultFolder(FolderType As OlDefaultFolders) As MAPIFolder
 End Interface
@@ -208,12 +236,6 @@ Public Class StoreClass
     Public ReadOnly Property StoreID As String Implements Store.StoreID
     ' The store's folder on disk; Nothing for a store in memory.
     Public ReadOnly Property FilePath As String Implements Store.FilePath
-
-    Public ReadOnly Property IsDataFileStore As Boolean Implements Store.IsDataFileStore
-        Get
-            Return True
-        End Get
-    End Property
 
     ' The account address: the store folder's name when it is an address, else user@machine.
     Public ReadOnly Property SmtpAddress As String

@@ -1,13 +1,8 @@
 ' Stand-in for Outlook's table views and folder fields (Microsoft.Office.Interop.Outlook): each
 ' folder has one table view whose columns (ViewFields) show item properties, built-in or
 ' user-defined (UserDefinedProperties of the folder). View.Save keeps the columns and the folder's
-' fields in the file ".view" of the folder's directory; View.Apply raises ViewSwitch on the
-' explorers showing the folder, so a host shows the columns again.
+' fields in the file ".view" of the folder's directory.
 Imports System.IO
-
-Public Enum OlViewType
-    olTableView = 0
-End Enum
 
 Public Class UserDefinedPropertyClass
     Friend Sub New(Name As String, Type As OlUserPropertyType)
@@ -75,7 +70,7 @@ Public Class ViewFieldClass
     End Sub
 
     Public ReadOnly Property ColumnFormat As ColumnFormatClass
-    Public ReadOnly Property ViewXMLSchemaName As String
+    Friend ReadOnly Property ViewXMLSchemaName As String
 End Class
 
 Public Class ViewFieldsClass
@@ -151,12 +146,6 @@ Public Class TableViewClass
         End Get
     End Property
 
-    Public ReadOnly Property ViewType As OlViewType
-        Get
-            Return OlViewType.olTableView
-        End Get
-    End Property
-
     Public ReadOnly Property ViewFields As ViewFieldsClass
 
     Private Function ViewFile() As String
@@ -173,10 +162,7 @@ Public Class TableViewClass
         File.WriteAllLines(Target, Lines)
     End Sub
 
-    ' Shows the view again in the explorers on the folder (ViewSwitch).
+    ' Shows the view again; the host's list has columns of its own, so there is nothing to redraw.
     Public Sub Apply()
-        For Each Expl As ExplorerClass In Folder.StoreObject.App.Explorers
-            If Expl.CurrentFolder Is Folder Then Expl.OnViewSwitch()
-        Next
     End Sub
 End Class

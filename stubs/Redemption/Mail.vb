@@ -22,12 +22,6 @@ Public Class RDOMail
         End Get
     End Property
 
-    Public ReadOnly Property MessageClass As String
-        Get
-            Return Item.MessageClass
-        End Get
-    End Property
-
     ' The account the message is sent with: the one of its store (or the first).
     Public ReadOnly Property Account As RDOAccount
         Get

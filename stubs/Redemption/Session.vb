@@ -16,7 +16,6 @@ Public Interface RDOSession
     Function GetMessageFromMsgFile(FileName As String, Optional CreateNew As Boolean = False) As RDOMail
     Function GetRDOObjectFromOutlookObject(OutlookObject As Object, Optional ForceMAPISession As Object = Nothing) As Object
     Property MAPIOBJECT As Object
-    ReadOnly Property LoggedOn As Boolean
     ReadOnly Property Offline As Boolean
     ReadOnly Property OutlookVersion As String
     ReadOnly Property ProfileName As String
@@ -98,12 +97,6 @@ Public Class RDOSessionClass
         Set(value As Object)
             Session = CType(value, OL.NameSpaceClass)
         End Set
-    End Property
-
-    Public ReadOnly Property LoggedOn As Boolean Implements RDOSession.LoggedOn
-        Get
-            Return Session IsNot Nothing
-        End Get
     End Property
 
     Public ReadOnly Property Offline As Boolean Implements RDOSession.Offline

@@ -3,6 +3,7 @@ Imports MailToFile365
 Imports Microsoft.Office.Interop.Access.Dao
 Imports Microsoft.Office.Interop.Outlook
 Imports Microsoft.Win32
+Imports Mono.Data.Sqlite
 
 ' The database register (setting GebruikDataBase): a mail's reference is the number of the
 ' record DatabaseController.AddDBRecord adds for it.
@@ -25,17 +26,14 @@ Public Class DatabaseRegisterTests
 
     ' The fields of one record, by name.
     Private Function Record(Number As Integer) As Dictionary(Of String, Object)
-        Dim Db As Database = New DBEngine().OpenDatabase(DBFile)
-        Try
-            Dim Rec As Recordset = Db.OpenRecordset("SELECT * FROM QryDocGeg WHERE Volgnummer = " & Number)
-            Dim Values As New Dictionary(Of String, Object)
-            For Each F As Field In Rec.Fields
-                Values(F.Name) = F.Value
-            Next
-            Return Values
-        Finally
-            Db.Close()
-        End Try
+        Using Connection As New SqliteConnection("Data Source=" & DBFile), Command As New SqliteCommand("SELECT * FROM QryDocGeg WHERE Volgnummer = @Number", Connection)
+            Connection.Open()
+            Command.Parameters.AddWithValue("@Number", Number)
+            Using Reader = Command.ExecuteReader()
+                Reader.Read()
+                Return Enumerable.Range(0, Reader.FieldCount).ToDictionary(Function(I) Reader.GetName(I), Function(I) Reader.GetValue(I))
+            End Using
+        End Using
     End Function
 
     <Fact>

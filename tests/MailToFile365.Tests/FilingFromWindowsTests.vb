@@ -2,7 +2,6 @@ Imports System.IO
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports MailToFile365
-Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop.Access.Dao
 Imports Microsoft.Office.Interop.Outlook
 
@@ -52,22 +51,12 @@ Public Class FilingFromWindowsTests
         Assert.StartsWith("Order 21 [A][»piet@klant.nl]", FiledFiles()(1))
     End Sub
 
-    Private Class RibbonButton
-        Implements IRibbonControl
-        Public Sub New(Id As String)
-            Me.Id = Id
-        End Sub
-        Public ReadOnly Property Id As String Implements IRibbonControl.Id
-        Public ReadOnly Property Tag As String Implements IRibbonControl.Tag
-        Public ReadOnly Property Context As Object Implements IRibbonControl.Context
-    End Class
-
     ' The pad opens from its ribbon button; mail dragged from the explorer onto it is filed into
     ' the pad's folder, but the Demo edition takes no more than 3 at a time.
     <Fact>
     Public Sub ThePadFilesTheExplorersSelectionIntoItsFolder()
         Dim Mails As Object() = {Deliver("Order 22"), Deliver("Order 23"), Deliver("Order 24"), Deliver("Order 25")}
-        Call New RibbonM2F().R_Action(New RibbonButton("M2F_Drop"))
+        Call New RibbonM2F().R_Action(New FromTheRibbon.RibbonButton("M2F_Drop"))
         Dim Pad As frmDragDrop = InteropForms.frmDragNDrop
         Try
             Pad.cboSaveIn.Text = Target

@@ -13,7 +13,7 @@ Public MustInherit Class FromTheRibbon
 
     Protected ReadOnly Unexpected As New List(Of String)
 
-    Private Class RibbonButton
+    Friend Class RibbonButton
         Implements IRibbonControl
         Public Sub New(Id As String)
             Me.Id = Id
