@@ -1,6 +1,5 @@
 Imports System.Globalization
 Imports System.IO
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' Edits one auto-archive rule: the Outlook folder (its FolderPath, "\\Store\Folder"), whether its

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Text
-Imports System.Windows.Forms
 Imports Microsoft.Win32
 
 ''' <summary>

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' Holds the plain dialogs of the simple save (RunSimpleSaveNET): a file-save dialog and a folder

@@ -1,5 +1,3 @@
-Imports System.Windows.Forms
-
 ''' <summary>
 ''' Dialog for the legacy run: the Windows folder whose earlier filed files are processed again,
 ''' with or without its subfolders, and the Fast and Files options. The caller sets the texts and

@@ -1,5 +1,4 @@
 Imports System.Globalization
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' Dialog for ManyToFile: the Outlook folder to file (with or without its subfolders), the Windows

@@ -24,7 +24,7 @@ Public Class AddInHost
     Private Ended As Boolean
 
     ' What the add-in's GetHostItem asks for: Outlook's Application.
-    Private Class HostServices
+    Public Class HostServices
         Implements IServiceProvider
 
         Private ReadOnly Outlook As ApplicationClass

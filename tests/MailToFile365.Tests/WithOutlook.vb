@@ -13,22 +13,11 @@ Public MustInherit Class WithOutlook
     Protected ReadOnly Outlook As ApplicationClass
     Protected ReadOnly AddIn As ThisAddIn
 
-    Private Class HostServices
-        Implements IServiceProvider
-        Private ReadOnly Host As ApplicationClass
-        Public Sub New(Host As ApplicationClass)
-            Me.Host = Host
-        End Sub
-        Public Function GetService(ServiceType As Type) As Object Implements IServiceProvider.GetService
-            Return If(ServiceType Is GetType(Application), Host, Nothing)
-        End Function
-    End Class
-
     Protected Sub New()
         WriteMail("Inbox", "offer.eml", "Piet Jansen <piet@klant.nl>", "Me <me@firma.nl>", "Offer 12")
         WriteMail("Sent Items", "reply.eml", "Me <me@firma.nl>", "Piet Jansen <piet@klant.nl>", "Re: Offer 12")
         Outlook = New ApplicationClass(StoreFolder)
-        AddIn = New ThisAddIn(New Microsoft.Office.Tools.Outlook.Factory(), New HostServices(Outlook))
+        AddIn = New ThisAddIn(New Microsoft.Office.Tools.Outlook.Factory(), New OutlookHost.AddInHost.HostServices(Outlook))
         DirectCast(AddIn, IEntryPoint).Initialize()
         DirectCast(AddIn, IEntryPoint).FinishInitialization()
         ' As at logon: the log (off outside debug mode) is there before anything is filed.
