@@ -8,8 +8,8 @@ Friend NotInheritable Class FOSplashScreen
     Friend Delegate Sub ClosedSS()
 
     ''' <summary>
-    ''' Raised only from FormClosed. Escape or a click only hide the form, so they never raise it;
-    ''' the exit label ends the About dialog, which raises it.
+    ''' Raised only from FormClosed. A click only hides the form, so it never raises it; Escape
+    ''' and the exit label end the About dialog, which raises it.
     ''' </summary>
     Friend Event SSClosed As ClosedSS
 
@@ -20,7 +20,10 @@ Friend NotInheritable Class FOSplashScreen
     Private Sub FOSplashScreen_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
 
         If e.KeyCode = Keys.Escape Then
-            ' Hide rather than Close keeps the instance reusable and does not raise SSClosed.
+            ' Hide rather than Close keeps the instance reusable. DialogResult ends the About dialog
+            ' (after Hide alone, Mono leaves the main window disabled); on the splash screen, which
+            ' is not a dialog, it changes nothing.
+            Me.DialogResult = DialogResult.Cancel
             Me.Hide()
         End If
 

@@ -165,7 +165,8 @@ Public Class SearchTests
                                                            Dim s = CType(f, FOSplashScreen)
                                                            Shown.Add(s.lblVersion.Text)
                                                            Shown.Add(s.lblCompany.Visible.ToString)
-                                                           Handler(s, "lblExit_Click")
+                                                           ' Escape first: only an About box first closed by it showed the fault.
+                                                           If i = 1 Then Handler(s, "FOSplashScreen_KeyDown", New KeyEventArgs(Keys.Escape)) Else Handler(s, "lblExit_Click")
                                                        End Sub))
                 Handler(Screen, "AboutFileOpenToolStripMenuItem_Click")
             End Using
