@@ -82,14 +82,16 @@ Class App_Logger
     End Function
 
     Private Sub Start(ByVal FullName As String)
+        ShutDown()
         _Indent = 0
-        _On = True
         _Writer = New IO.StreamWriter(FullName)
+        _On = True
         _Writer.WriteLine(A() & "BEGIN LOGGER")
         _Writer.WriteLine(A() & My.Application.Info.AssemblyName & " - Version " & Library.GetVersion() & "; OS Version: " & System.Environment.OSVersion.ToString)
     End Sub
 
     Friend Sub ShutDown()
+        _On = False
         If _Writer Is Nothing Then Exit Sub
         _Writer.WriteLine(A() & "END LOGGER")
         _Writer.Flush()
