@@ -115,11 +115,12 @@ Public Class Find
         ' a b " enables it, "ab " does not.
         cboLocation.Enabled = txtFind.Text.Trim <> ""
         cboCondition.Enabled = txtFind.Text.Trim.Contains(" ")
-        If txtFind.Text = "" Then
+        If txtFind.Text.Trim = "" Then
             lblIn.ForeColor = SystemColors.GrayText
             lblCondition.ForeColor = SystemColors.GrayText
         Else
             If txtFind.Text.Trim.Contains(" ") Then
+                lblIn.ForeColor = SystemColors.ControlText
                 lblCondition.ForeColor = SystemColors.ControlText
             Else
                 lblIn.ForeColor = SystemColors.ControlText
