@@ -214,6 +214,7 @@ Friend Class GetProperties21
                         Case "Attachments" : m_Attachments = sValue
                         Case "MailToFile" : m_MailToFile = sValue
                         Case "MailID" : m_MailID = sValue
+                        Case "Status" : m_Status = sValue
                         Case "In/Out" : m_InOut = sValue
                         Case "Ref" : m_Ref = sValue
                         Case "Outlook Version" : m_OutlookVersion = sValue
@@ -246,6 +247,7 @@ Friend Class GetProperties21
             ' The HResult is kept in front of the message for COM errors from DSOFile.
             m_ErrorMsg = ex.HResult.ToString & ": " & ex.Message
             MainScreen.Logger.Error_(System.Reflection.MethodBase.GetCurrentMethod.Name, m_ErrorMsg)
+            If Library.PropReader() IsNot Nothing Then Library.PropReader.Close()
         Finally
             m_CustProps = Nothing
             m_DocProps = Nothing
