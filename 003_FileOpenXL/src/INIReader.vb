@@ -21,7 +21,7 @@ Friend Class INIReader
         If _INIFile = "" Then Return False
 
         If Not FileIO.FileSystem.FileExists(_INIFile) Then Return False
-        Dim sr As IO.StreamReader
+        Dim sr As IO.StreamReader = Nothing
         Dim Txt As String
         Dim Section As String = ""
         Try
@@ -59,6 +59,7 @@ Friend Class INIReader
             sr.Close()
             Return True
         Catch ex As Exception
+            If sr IsNot Nothing Then sr.Close()
             MainScreen.Logger.Error_("INIReader.Read", ex.Message)
             Return False
         End Try
