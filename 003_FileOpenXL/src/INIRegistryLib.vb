@@ -69,10 +69,11 @@ Module INIRegistryLib
 
     Friend Function GetNoDrives() As Integer
         Try
-            Dim key As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Policies\Explorer")
-            If key Is Nothing Then Return 0
-            ' A missing NoDrives value reads as 0, and so does any error.
-            Return CInt(key.GetValue("NoDrives", 0))
+            Using key As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Policies\Explorer")
+                If key Is Nothing Then Return 0
+                ' A missing NoDrives value reads as 0, and so does any error.
+                Return CInt(key.GetValue("NoDrives", 0))
+            End Using
         Catch ex As Exception
             Return 0
         End Try
@@ -83,7 +84,7 @@ Module INIRegistryLib
         Dim sReturn As String = DefaultValue
         Try
             ' Reads the default user profile under HKEY_USERS, not the current user.
-            key = Registry.Users.OpenSubKey(".DEFAULT\\Software\\MailToFile", RegistryKeyPermissionCheck.ReadWriteSubTree)
+            key = Registry.Users.OpenSubKey(".DEFAULT\\Software\\MailToFile", RegistryKeyPermissionCheck.ReadSubTree)
             If key Is Nothing Then Return DefaultValue
             Dim value As Object = key.GetValue(KeyName)
             If value Is Nothing Then Return DefaultValue
@@ -148,6 +149,7 @@ Module INIRegistryLib
                         optionsKey = Nothing
                         Return docPath.ToString
                     End If
+                    optionsKey.Close()
                 End If
             Next
         Catch ex As Exception
@@ -338,7 +340,9 @@ Module INIRegistryLib
             Dim vv As List(Of String)
             ' MRUFolderList is one pipe-separated string. If the key or the value is missing, this
             ' chained call throws, the error is logged, and the dropdown gets no recent folders.
-            vv = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(GetSubKey(RegType.MailToFile_USER_SETTINGS), True).GetValue("MRUFolderList").ToString.Split("|").ToList
+            Using mruKey As RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(GetSubKey(RegType.MailToFile_USER_SETTINGS), True)
+                vv = mruKey.GetValue("MRUFolderList").ToString.Split("|").ToList
+            End Using
             Dim tmpDropDownWidth As Integer = dd.DropDownWidth
             Dim itemLength As Integer = 0
             For i = 0 To vv.Count - 1
