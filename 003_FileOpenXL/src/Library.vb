@@ -165,8 +165,8 @@ Module Library
             exInfo.nShow = SW_SHOWMAXIMIZED
          End If
 
-         Dim rc As Long = ShellExecuteEx(exInfo)
-         If Not (rc = 0 Or rc = -1) Then
+         Dim rc As Long = If(ShellExecuteEx(exInfo), 0, System.Runtime.InteropServices.Marshal.GetLastWin32Error())
+         If rc <> 0 Then
             _lastSEError = ShellExecError(rc)
             Return False
          End If
@@ -374,6 +374,7 @@ Module Library
          prc.StartInfo.UseShellExecute = True
          prc.Start()
          Application.DoEvents()
+         prc.Dispose()
          prc = Nothing
          Return True
       Catch ex As Exception
@@ -437,7 +438,7 @@ Module Library
 
          ' Kijk in M_ID string waar eerste spatie staat.
          LkI = M_ID.IndexOf(" ")
-         If LkI = 0 Then
+         If LkI <= 0 Then
             Return ""
          End If
 
@@ -636,7 +637,7 @@ Module Library
             HeadChars = Dir.IndexOf("\")
             Root = Dir.Substring(Dir.IndexOf("\"))
          Else
-            Return Dir.Substring(43) & ".."
+            Return Dir.Substring(0, MaxChars) & ".."
          End If
 
          Dim s() As String = Dir.Substring(HeadChars).Split("\".ToCharArray)
@@ -727,10 +728,12 @@ Module Library
          DateTimeString = oEmlFileInfo.LastWriteTime.ToString
 
          oMsgFileInfo = New IO.FileInfo(RenameExtension(oEmlFileInfo.FullName, "m2f"))
-         If oMsgFileInfo.Exists Then oMsgFileInfo.Delete()
-         ' FileInfo.MoveTo repoints oEmlFileInfo at the new ".m2f" path, so the Open below and the
-         ' returned MsgFullName both use the renamed file, not the original name.
-         oEmlFileInfo.MoveTo(oMsgFileInfo.FullName)
+         If Not String.Equals(oMsgFileInfo.FullName, oEmlFileInfo.FullName, StringComparison.OrdinalIgnoreCase) Then
+            If oMsgFileInfo.Exists Then oMsgFileInfo.Delete()
+            ' FileInfo.MoveTo repoints oEmlFileInfo at the new ".m2f" path, so the Open below and the
+            ' returned MsgFullName both use the renamed file, not the original name.
+            oEmlFileInfo.MoveTo(oMsgFileInfo.FullName)
+         End If
          f &= "a"
 
          oMsgFileInfo = Nothing
@@ -902,9 +905,9 @@ Module Library
          Else
             ' Zoek ofwel eerste verwijzing of eerste '['
             Pos = oEmlFileInfo.Name.IndexOf(" Ref ")
-            If Pos = 0 Then Pos = oEmlFileInfo.Name.IndexOf("[")
+            If Pos <= 0 Then Pos = oEmlFileInfo.Name.IndexOf("[")
          End If
-         If Pos = 0 Then
+         If Pos <= 0 Then
             ErrMsg = "Unexpected filename: " & oEmlFileInfo.Name
             Return ""
          End If
@@ -930,8 +933,10 @@ Module Library
                Else
                   Ref = Ref.Substring(0, p)
                End If
+               Confirmed = CheckLength(GetDir(oEmlFileInfo.DirectoryName), " Ref " & Ref & oEmlFileInfo.Name.Substring(Pos + " Ref ".Length + Ref.Length), NewTitle)
+            Else
+               Confirmed = CheckLength(GetDir(oEmlFileInfo.DirectoryName), oEmlFileInfo.Name.Substring(Pos), NewTitle)
             End If
-            Confirmed = CheckLength(GetDir(oEmlFileInfo.DirectoryName), " Ref " & Ref & oEmlFileInfo.Name.Substring(Pos + " Ref ".Length + Ref.Length), NewTitle)
          End If
          Return Confirmed
       Catch ex As Exception
@@ -1099,6 +1104,7 @@ Module Library
                   End While
                End If
                BackupSuccess = success
+               Return BackupSuccess
             End If
 
             MainScreen.Logger.Log("Deleting TargetFile...")
@@ -1351,6 +1357,7 @@ Module Library
       Dim result As String = netProcess.StandardOutput.ReadToEnd()
 
       netProcess.WaitForExit()
+      netProcess.Dispose()
 
       Dim lines() As String = Split(result, vbCrLf)
 
