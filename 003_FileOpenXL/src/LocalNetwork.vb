@@ -102,31 +102,39 @@ Module LocalNetwork
             Command = GetDir(Environment.GetFolderPath(Environment.SpecialFolder.System), True)
             Command = Command & "net.exe use " & DriveLetter & ": " & Mapping
             MainScreen.Logger.Log("EXECUTING: " & Command)
-            ' The command is relaunched on each pass until the drive letter appears. The loop
-            ' stops after five passes, with about 100 ms between them.
-            While True
-                TaskID = Shell(Command, AppWinStyle.Hide, False)
-                If TaskID <> 0 Then
-                    Application.DoEvents()
-                    If LogicalDriveExists(DriveLetter) Then Exit While
-                End If
+            ' The command is launched once and polled until the drive letter appears or the process
+            ' has ended. The loop stops after 600 passes, with about 100 ms between them.
+            TaskID = Shell(Command, AppWinStyle.Hide, False)
+            While TaskID <> 0
+                Application.DoEvents()
+                If LogicalDriveExists(DriveLetter) OrElse NetProcessEnded(TaskID) Then Exit While
                 Thread.Sleep(100)
                 Application.DoEvents()
                 counter += 1
-                If counter = 5 Then Exit While
+                If counter = 600 Then Exit While
             End While
             MainScreen.Logger.Value("TaskID", TaskID.ToString)
             MainScreen.Logger.Value("loops", (counter + 1).ToString)
             MainScreen.Logger.Value("Directory.Exists(" & PathName.Substring(0, 3).ToString & ")", IO.Directory.Exists(PathName.Substring(0, 3)).ToString)
             MainScreen.Logger.Value("Drive.Exists(" & PathName.Substring(0, 1).ToString & ")", LogicalDriveExists(PathName.Substring(0, 1)).ToString)
-            ' The result reflects whether the last launch returned a task id, not whether the
-            ' drive now exists.
-            Return TaskID <> 0
+            ' The result reflects whether the drive letter now exists, not whether a launch
+            ' returned a task id.
+            Return LogicalDriveExists(DriveLetter)
         Catch ex As Exception
             MainScreen.Logger.Error_("", ex.Message)
             Return False
         Finally
             MainScreen.Logger.MethodTrace("ForceMapping", False)
+        End Try
+    End Function
+
+    Private Function NetProcessEnded(ProcessId As Double) As Boolean
+        Try
+            Using netProcess As Process = Process.GetProcessById(CInt(ProcessId))
+                Return netProcess.HasExited
+            End Using
+        Catch ex As Exception
+            Return True
         End Try
     End Function
 
@@ -313,8 +321,8 @@ Module LocalNetwork
     End Function
 
     ''' <summary>
-    ''' "x:\data" gives "X". An empty value, a non-letter first character, or a lowercase letter in
-    ''' second place gives "".
+    ''' "x:\data" gives "X". An empty value, a non-letter first character, or anything but a colon
+    ''' in second place gives "".
     ''' </summary>
     Friend Function GetDriveLetter(ByRef PathName As String, Optional ByRef UpperCase As Boolean = True) As String
         Try
@@ -323,7 +331,7 @@ Module LocalNetwork
             ' LCase runs first, so this checks only for a-z.
             If Asc(Result) < 97 Or Asc(Result) > 122 Then Return "" 'not a char
             If Len(PathName) > 1 Then
-                If Asc(Mid(PathName, 2, 1)) >= 97 And Asc(Mid(PathName, 2, 1)) <= 122 Then Return "" 'not a double char!
+                If Mid(PathName, 2, 1) <> ":" Then Return "" 'not a double char!
             End If
             If UpperCase Then
                 Return UCase(Result)
