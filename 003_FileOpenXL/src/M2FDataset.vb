@@ -12,8 +12,8 @@ Friend Class M2FDataset
     End Sub
 
     Public Sub New(ByVal DirName As String)
-        MyBase.New()
-        ' DirName names the inner dataset, not this one.
+        MyBase.New(DirName)
+        ' DirName names this dataset and the inner one.
         _ds = New DataSet(DirName)
     End Sub
 
