@@ -187,7 +187,7 @@ Friend Class MailSave
             Return ResultC
         Catch ex As Exception
             _ErrorMsg = "WriteAllSubdirs: " & ex.Message
-            CloseXmlWriter(False)
+            CloseXmlWriter(True)
             Return False
         Finally
             _XmlWriter = Nothing
@@ -226,7 +226,7 @@ Friend Class MailSave
             Return ResultC
         Catch ex As Exception
             _ErrorMsg = "WriteFolderDate: " & ex.Message
-            CloseXmlWriter(False)
+            CloseXmlWriter(True)
             Return False
         Finally
             _XmlWriter = Nothing
@@ -322,6 +322,10 @@ Friend Class MailSave
             ' With KeepErrorMsg True, the message already set by the caller is kept and this
             ' failure is not recorded.
             If Not KeepErrorMsg Then _ErrorMsg = "CloseXmlWriter: " & ex.Message
+            Try
+                _XmlWriter.Close()
+            Catch
+            End Try
             Return False
         Finally
             _XmlWriter = Nothing
