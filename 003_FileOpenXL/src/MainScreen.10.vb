@@ -243,6 +243,7 @@ Partial Public Class MainScreen
                 ' have the same count.
                 If .Columns.Count <> dgvColInfo.Columns.Count Then
                     Logger.Error_("SetDgvDataSource", "COLUMNS.COUNT DOES NOT MATCH! (" + .Columns.Count.ToString + " VS " + dgvColInfo.Columns.Count.ToString)
+                    .ResumeLayout()
                     Return False
                 End If
 
@@ -288,6 +289,7 @@ Partial Public Class MainScreen
 
         Catch ex As Exception
             Logger.Error_("SetDgvDataSource", ex.Message)
+            dgvMsgData.ResumeLayout()
             Return False
         Finally
             _SkipEvent = False
@@ -318,6 +320,7 @@ Partial Public Class MainScreen
 
         Catch ex As Exception
             Logger.Error_("UpdateColumnValues", ex.Message)
+            dgvMsgData.ResumeLayout()
         End Try
 
     End Sub
@@ -397,7 +400,7 @@ Partial Public Class MainScreen
 
     Private Sub RenewSubdirs(DirName As String)
 
-        Dim writer As XmlWriter
+        Dim writer As XmlWriter = Nothing
         Try
 
             Dim SubdirFile As String = Library.GetDir(DirName, True) + "Subdirs.m2fxml"
@@ -432,6 +435,7 @@ Partial Public Class MainScreen
         Catch ex As Exception
             Logger.Error_("RenewSubdirs", ex.Message)
         Finally
+            If writer IsNot Nothing Then writer.Close()
             writer = Nothing
         End Try
 
@@ -530,7 +534,7 @@ Partial Public Class MainScreen
             Dim IT As IEnumerable(Of Xml.Linq.XElement) = zipData.Root.Elements(Xml.Linq.XName.Get("MailItem", "")).Where(Function(xEl) xEl.Element(Xml.Linq.XName.Get("mi_MsgFile", "")).Value.Split("\"c).Last = MsgName)
 
             Dim Flag As Boolean = False
-            For Each MailToDelete As Xml.Linq.XElement In IT
+            For Each MailToDelete As Xml.Linq.XElement In IT.ToList()
                 If Flag Then
                     MailToDelete.Remove()
                 Else
@@ -542,7 +546,7 @@ Partial Public Class MainScreen
 
             ' The index is rewritten only when something was removed. True is returned even when
             ' no entry matched.
-            If Flag Then CloseAndSave(zipData, FI.FullName)
+            If Flag AndAlso Not CloseAndSave(zipData, FI.FullName) Then Return False
             Return True
         Catch
             Return False
