@@ -331,11 +331,11 @@ Partial Public Class MainScreen
     Private Sub dgvMsgData_CellMouseDoubleClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles dgvMsgData.CellMouseDoubleClick
         If _BusyExporting Then Return
         Try
-            If _SkipDblClick = False Then
+            If _SkipDblClick = False OrElse e.RowIndex >= 0 Then
                 OpenMsgFiles()
             End If
         Catch ex As Exception
-
+            Logger.Error_("dgvMsgData_CellMouseDoubleClick", ex.Message)
         Finally
             ' The flag is cleared after every double-click, so one header click swallows at most
             ' one double-click.
@@ -412,7 +412,7 @@ Partial Public Class MainScreen
             Logger.Error_("dgvMsgData_ColumnHeaderMouseClick", ex.Message)
         Finally
             ' This runs in Finally, so every header click, even a failed one, makes the next
-            ' double-click on the grid skip OpenMsgFiles. A fast second header click therefore
+            ' double-click on a column header skip OpenMsgFiles. A fast second header click therefore
             ' does not open messages.
             _SkipDblClick = True
         End Try
@@ -494,8 +494,8 @@ Partial Public Class MainScreen
 
         myLogFile &= "\Mylogfile.log"
 
-        aText = Timing.Hour.ToString("00") & ":" & Timing.Minute.ToString("00") &
-                Timing.Second.ToString("00")
+        aText = Timing.Hour.ToString("00") & ":" & Timing.Minute.ToString("00") & ":" &
+                Timing.Second.ToString("00") & " "
         aText &= Line
         ' An existing file is appended to. A new file gets a year-month-day line first. Any I/O
         ' failure is silently ignored.
@@ -595,7 +595,7 @@ Partial Public Class MainScreen
             Logger.Log("Looking for directory '" & tscbDirectories.Text.Trim & "' (F5?) SelectedIndexChanged")
             SetDirectoriesText(tscbDirectories.Text.Trim)
         Catch ex As Exception
-
+            Logger.Error_("tscbDirectories_SelectedIndexChanged", ex.Message)
         End Try
     End Sub
 
