@@ -626,7 +626,7 @@ Partial Public Class MainScreen
             ' Outside the grid, the key press is passed on as Ctrl+C, so the focused control does
             ' its own copy.
             If Not dgvMsgData.Focused Then
-                SendKeys.Send("^C")
+                SendKeys.Send("^c")
                 Exit Sub
 
             End If
