@@ -11,6 +11,7 @@ Partial Public Class MainScreen
         ' Captured before Try so Finally can restore it on every path, including the early
         ' returns.
         Dim prevCulture As CultureInfo = Thread.CurrentThread.CurrentCulture
+        Dim xlApp As Object = Nothing
 
         Try
             If MsgBox(My.Resources.Export, vbQuestion + vbYesNo) = vbNo Then
@@ -31,7 +32,7 @@ Partial Public Class MainScreen
             ' captured above, is restored in Finally.
             Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
             Const imActiveListSheet = 1
-            Dim xlApp = CreateObject("Excel.Application")
+            xlApp = CreateObject("Excel.Application")
             Dim xlWorkBook = xlApp.Workbooks.Add
             Dim xlSheets = xlWorkBook.Worksheets
             Dim sheet = xlWorkBook.Worksheets.Item(imActiveListSheet)
@@ -123,6 +124,12 @@ Partial Public Class MainScreen
             End If
         Catch ex As Exception
             Logger.Error_("tsBtnExcel_Click", ex.Message)
+            If xlApp IsNot Nothing Then
+                Try
+                    xlApp.Visible = True
+                Catch
+                End Try
+            End If
             Me.Cursor = Cursors.Default
             MsgBox(ex.Message, vbCritical, My.Application.Info.ProductName)
         Finally
@@ -440,7 +447,7 @@ Partial Public Class MainScreen
                         ' Names are compared case-insensitively here, unlike GetNode.
                         If tv.Nodes(0).Nodes(irow).Text.ToLower = SubNodeName.ToLower Then
                             FuncTrace &= "e"
-                            Return tv.Nodes(irow)
+                            Return tv.Nodes(0).Nodes(irow)
                         End If
                     Next
                 End If
