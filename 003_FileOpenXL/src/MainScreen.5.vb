@@ -187,6 +187,7 @@ Partial Public Class MainScreen
             'Refresh gridview
             DatagridDisplay()
         Catch ex As Exception
+            Logger.Error_("RefreshNode", ex.Message)
             Cursor = Cursors.Default
             tsStatusLabel.Text = ""
         Finally
@@ -452,7 +453,7 @@ Partial Public Class MainScreen
         Try
             For Each p As System.Diagnostics.Process In System.Diagnostics.Process.GetProcesses
                 If p.ProcessName.ToLower.ToLower = ProcessName.ToLower Then
-                    SetActiveWindow(p.Handle)
+                    SetActiveWindow(p.MainWindowHandle)
                 End If
             Next
         Catch ex As Exception
@@ -478,11 +479,13 @@ Partial Public Class MainScreen
 
                 AddHandler .Exited, AddressOf ProcessExited
                 'Start and wait for exit
-                .Start()
-                ' This blocks the UI thread until the started program exits.
-                .WaitForExit()
+                If .Start() Then
+                    ' This blocks the UI thread until the started program exits.
+                    .WaitForExit()
+                End If
                 Application.DoEvents()
             End With
+            SEWEProcess.Dispose()
             SEWEProcess = Nothing
             ShellExecWithEvents = True
         Catch FoException As Exception
@@ -497,7 +500,7 @@ Partial Public Class MainScreen
         Dim TotalHeight As Single = 0
         Dim SizeF As Drawing.SizeF
         Dim DrawingFont As Drawing.Font = dgvMsgData.RowHeadersDefaultCellStyle.Font
-        Dim GDIText As Drawing.Graphics = Drawing.Graphics.FromHwnd(Me.Handle())
+        Using GDIText As Drawing.Graphics = Drawing.Graphics.FromHwnd(Me.Handle())
 
         With dgvMsgData
             For i As Integer = 0 To .Columns.Count - 1
@@ -511,6 +514,7 @@ Partial Public Class MainScreen
                 End If
             Next
         End With
+        End Using
 
         ' Used when no column has header text.
         Return dgvMsgData.ColumnHeadersHeight
@@ -559,9 +563,11 @@ Partial Public Class MainScreen
                 Me.Cursor = Cursors.WaitCursor
                 tForm.Dispose()
                 tForm = Nothing
+                Me.Cursor = Cursors.Default
             End If
             Return True
         Catch ex As Exception
+            Me.Cursor = Cursors.Default
             Logger.Error_("DisposeTitleForm", ex.Message)
             Return False
         End Try
