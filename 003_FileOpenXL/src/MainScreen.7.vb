@@ -177,7 +177,6 @@ Partial Public Class MainScreen
                     aCounter &= "i"
                     DT = CheckXmlDirectory(Dirname, DT)
                     DT = CheckConstraint(DT)
-                    _DataTable.Merge(DT, True)
 
                     _DataTable = TryMerge(DT)
                 End If
