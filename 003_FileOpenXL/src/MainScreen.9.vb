@@ -237,6 +237,7 @@ Partial Public Class MainScreen
 
     Private Sub Export2Excel()
         Dim LastCC = Thread.CurrentThread.CurrentCulture
+        Dim ExcelObject As Object = Nothing
         logger.Log("Exporting names to Excel (Extra)")
 
         Try
@@ -259,7 +260,7 @@ Partial Public Class MainScreen
             Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
             'http://www.java2s.com/Code/ASPNet/MSOffice/DatareaderexporttoMicrosoftExcel.htm
 
-            Dim ExcelObject As Object = CreateObject("Excel.Application", "")
+            ExcelObject = CreateObject("Excel.Application", "")
             Dim objWorkBook = ExcelObject.Workbooks.Add
             Dim objWorkSheets = objWorkBook.Worksheets
             Dim objWorkSheet = objWorkBook.Worksheets.Item(1)
@@ -379,10 +380,10 @@ Partial Public Class MainScreen
                     XLCol += 1
                 Next
 
+                XLRow += 1
+
                 ' The interrupt is checked only after a full row, so a row is never half written.
                 If _Interrupt Then Exit For
-
-                XLRow += 1
             Next
 
             tsStatusLabel.Text = My.Resources.Ready
@@ -400,6 +401,12 @@ Partial Public Class MainScreen
             Application.DoEvents()
         Catch ex As Exception
             logger.Error_("tsBtnExcel_Click", ex.Message)
+            If ExcelObject IsNot Nothing Then
+                Try
+                    ExcelObject.Visible = True
+                Catch
+                End Try
+            End If
             Me.Cursor = Cursors.Default
             MsgBox(ex.Message,
                     MsgBoxStyle.Critical,
