@@ -57,12 +57,13 @@ Friend Class MsgFile
             _Path = Library.GetDir(DirectoryOrFileName, True)
         Else
             ' InStrRev is 1-based, so pos points just past the backslash. For "C:\Mail\a.msg", pos
-            ' is 8, _FileName is "a.msg" and _FullName holds only "C:\Mail\". _Path is not set on
-            ' this branch.
+            ' is 8, _FileName is "a.msg", _FullName holds the whole name and _Path comes from
+            ' "C:\Mail".
             Dim pos As Integer = InStrRev(DirectoryOrFileName, "\")
             If pos > 0 Then
                 _FileName = DirectoryOrFileName.Substring(pos)
-                _FullName = DirectoryOrFileName.Substring(0, pos)
+                _FullName = DirectoryOrFileName
+                _Path = Library.GetDir(DirectoryOrFileName.Substring(0, pos - 1), True)
             Else
                 _FileName = DirectoryOrFileName
                 _FullName = DirectoryOrFileName
@@ -330,7 +331,7 @@ Friend Class MsgFile
         If M_ID.Length < 19 Then Return ""
 
         Dim loc As Integer = M_ID.IndexOf(" ")
-        If loc = 0 Then Return ""
+        If loc <= 0 Then Return ""
 
         Dim MD As String = M_ID.Substring(0, loc)
         Dim TM As String = M_ID.Substring(loc + 1)
@@ -345,10 +346,10 @@ Friend Class MsgFile
         TM = TM.Replace("-", "").Replace(" ", "").Replace(".", "")
 
         loc = MD.IndexOf("-")
-        If loc = 0 Then
+        If loc <= 0 Then
             loc = MD.IndexOf(".")
         End If
-        If loc = 0 Then
+        If loc <= 0 Then
             loc = MD.IndexOf("/")
         End If
 
