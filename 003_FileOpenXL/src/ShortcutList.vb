@@ -11,8 +11,9 @@ Friend Class ShortcutList
             Return _ListOfFullNames
         End Get
         Set(ByVal value As List(Of String))
-            ' Appends one empty slot per name, to be filled later by Path.
+            ' Starts over with one empty slot per name, to be filled later by Path.
             _ListOfFullNames = value
+            _ResolvedPaths.Clear()
             For i As Integer = 0 To (_ListOfFullNames.Count - 1)
                 _ResolvedPaths.Add("")
             Next
