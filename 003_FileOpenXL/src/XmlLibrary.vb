@@ -116,7 +116,7 @@ Module XmlLibrary
         End Try
     End Function
     ''' <summary>
-    ''' Removes characters 0-8 and 14-31 but keeps 9-13 (tab, line feed, vertical tab, form feed,
+    ''' Removes characters 0-8, 11, 12 and 14-31 but keeps 9, 10 and 13 (tab, line feed,
     ''' carriage return). Nothing and "" both return "". On an error the input is returned
     ''' unchanged.
     ''' </summary>
@@ -127,6 +127,8 @@ Module XmlLibrary
             For icnt As Integer = 0 To 8
                 s = s.Replace(Chr(icnt), "")
             Next
+
+            s = s.Replace(Chr(11), "").Replace(Chr(12), "")
 
             For icnt As Integer = 14 To 31
                 s = s.Replace(Chr(icnt), "")
