@@ -889,9 +889,9 @@ Module AddInCode
                     Dim InReg As String = SearchInfo.Data.FileTitle & SearchInfo.Data.FileRef
                     PublicValues.LogValue("strSubject", InReg)
                     PublicValues.LogValue("sInfo.Data.Receivers(0)", SearchInfo.Data.Receivers(0))
-                    ' Like uses the current subject as the pattern. Characters such as *, ?, # and
-                    ' [ in that subject act as wildcards, not as literal text.
-                    ToegangsTitel = InReg Like strTitel
+                    ' The stored title is compared with the current subject as literal text.
+                    ' Characters such as *, ?, # and [ have no special meaning.
+                    ToegangsTitel = (InReg = strTitel)
                     Rec0Gelijk = CompareReceivers(SearchInfo.Data.Receivers, rcvList)
 
                     PublicValues.LogValue("TitleGelijk", ToegangsTitel.ToString)
@@ -1106,7 +1106,7 @@ Err_CompareReceivers:
                 End If
             ElseIf MailObject IsNot Nothing Then
                 flow &= "h"
-                If M2FLib.MyCompareEntryIDs(TryCast(MailObject, M2F_Mail).SaveSentMessageFolder.EntryID, PublicValues.MainAddIn.GetOLMailTempFolder.EntryID) Then
+                If M2FLib.MyCompareEntryIDs(MailObject.SaveSentMessageFolder.EntryID, PublicValues.MainAddIn.GetOLMailTempFolder.EntryID) Then
                     flow &= "i"
                     PublicValues.LogValue("De nieuwe SaveSentMessageFolder (2)", DefSentMessFoldName)
                     Try
