@@ -37,6 +37,7 @@ Friend Class CDatabase
         DBRec = DBObj.OpenRecordset("SELECT * FROM QryDocGeg WHERE " & IDColumn & "=" & ID)
         ' An empty result, a closed database or an error all give Nothing.
         If DBRec.BOF And DBRec.EOF Then
+          DBRec.Close()
           Return Nothing
         Else
           Return DBRec
@@ -59,9 +60,10 @@ Friend Class CDatabase
     ' Each letter marks a step that was reached, and the string is logged on exit. For example,
     ' "abcde" without "h" means the failure happened while fields were being copied.
     Dim _diag As String = "a"
+    Dim DBRec As MSAccessDB.Recordset = Nothing
     Try
       LogMethodTrace("UpdERecord", True)
-      Dim DBRec As MSAccessDB.Recordset = GetERecord(TableName, IDColumn, RecSet.Fields(IDColumn).Value)
+      DBRec = GetERecord(TableName, IDColumn, RecSet.Fields(IDColumn).Value)
       _diag = _diag & "b"
       If DBRec Is Nothing Then
         Return False
@@ -87,14 +89,22 @@ Friend Class CDatabase
         DBRec.Update(, False)
         _diag = _diag & "i"
         DBRec.Close()
+        DBRec = Nothing
       End If
       _diag = _diag & "j"
-      DBRec = Nothing
       Return True
     Catch ex As Exception
       LogError(ex, "")
       Return False
     Finally
+      If DBRec IsNot Nothing Then
+        Try
+          DBRec.Close()
+        Catch ex As Exception
+          LogError(ex, "")
+        End Try
+        DBRec = Nothing
+      End If
       LogMethodTrace("UpdERecord (" & _diag & ")", False)
     End Try
   End Function
