@@ -154,17 +154,18 @@ Friend Module Conversions
             RetVal = Nothing
             If Info Like "" Then Return Nothing
 
-            ' Exactly three characters are taken as the prefix. This matches a year prefix that
-            ' keeps its dot, as DBRefToTPBIm2f produces.
-            RetVal.VoorloopRef = Left$(Info, 3)
+            ' The prefix runs up to and including the first dot. This matches a year prefix that
+            ' keeps its dot, as DBRefToTPBIm2f produces. Without a dot there is no prefix.
+            Dim ix As Integer = InStr(Info, ".")
+            RetVal.VoorloopRef = Left$(Info, ix)
             If REG.GebruikAchterRef Then
                 ' Example with GebruikAchterRef: "24.1234u" gives VoorloopRef "24.", Referentie
-                ' "1234" and AchterRef "u". With fewer than four characters the length goes
+                ' "1234" and AchterRef "u". When nothing follows the prefix the length goes
                 ' negative, Mid$ throws, and Nothing is returned.
-                RetVal.Referentie = Mid$(Info, 4, Len(Info) - 4)
+                RetVal.Referentie = Mid$(Info, ix + 1, Len(Info) - ix - 1)
                 RetVal.AchterRef = Right$(Info, 1)
             Else
-                RetVal.Referentie = Mid$(Info, 4)
+                RetVal.Referentie = Mid$(Info, ix + 1)
                 RetVal.AchterRef = ""
             End If
 
@@ -216,7 +217,7 @@ Friend Module Conversions
         Catch ex As Exception
             LogError(ex, "CompareTimes")
             LogValue("Time1.ToString", Time1.ToString)
-            LogValue("Time1.ToString", Time1.ToString)
+            LogValue("Time2.ToString", Time2.ToString)
 
             Return False
 
@@ -256,7 +257,7 @@ Friend Module Conversions
         Catch ex As Exception
             LogError(ex, "CompareTimes (string) (" & Steps & ")")
             LogValue("Time1.ToString", Time1.ToString)
-            LogValue("Time1.ToString", Time1.ToString)
+            LogValue("Time2.ToString", Time2.ToString)
             Return False
 
         End Try
@@ -380,8 +381,12 @@ Friend Module Conversions
             If IsDate(MainArr(6)) Then RetVal.Data.SI_DateTime = CDate(MainArr(6))
             RetVal.ItemSending = CBool(MainArr(7))
             RetVal.NewMail = CBool(MainArr(8))
-            For Index As Integer = 0 To 6
-                RetVal.SaveAsOptions(Index) = CInt(SaveOptionsArr(Index - LBound(SaveOptionsArr)))
+            For Index As Integer = 0 To min(6, UBound(SaveOptionsArr))
+                If IsNumeric(SaveOptionsArr(Index - LBound(SaveOptionsArr))) Then
+                    RetVal.SaveAsOptions(Index) = CInt(SaveOptionsArr(Index - LBound(SaveOptionsArr)))
+                Else
+                    RetVal.SaveAsOptions(Index) = BoolToInt(CBool(SaveOptionsArr(Index - LBound(SaveOptionsArr))))
+                End If
             Next
 
             For Index As Integer = LBound(RetVal.AttachmentIO) To UBound(RetVal.AttachmentIO)
