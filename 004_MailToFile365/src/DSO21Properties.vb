@@ -399,6 +399,7 @@ Module DSO21Properties
         Dim NewName As String = ""
         Dim tmpNewName As String
         Dim Accepted As Boolean
+        Dim CopyBack As Boolean = False
         Dim Teller As String = "a"
         Try
             PublicValues.LogMethodTrace("Update1")
@@ -438,8 +439,7 @@ Module DSO21Properties
                                         Accepted = False
                                     Else
                                         LogLog("Gelukt! Nu kopieren")
-                                        File.Copy(tmpNewName, FullName, True)
-                                        LogLog("Gekopieerd naar: " + FullName)
+                                        CopyBack = True
                                     End If
                                 Else
                                     PublicValues.LogError("PropReader Is Nothing", -222)
@@ -490,6 +490,14 @@ Module DSO21Properties
                 Teller += "h"
                 If Not CustomPropertyHasValue(CustProps, "MailID", EMailProps.CP_MailID) Then
                     PublicValues.LogError(FullName & " has not had its properties updated.", 0)
+                End If
+                If CopyBack Then
+                    If PropReaderClose(True, True) Then
+                        File.Copy(tmpNewName, FullName, True)
+                        LogLog("Gekopieerd naar: " + FullName)
+                    Else
+                        Accepted = False
+                    End If
                 End If
             Else
                 PublicValues.LogError("Document properties not initialized", 0)
@@ -617,6 +625,7 @@ Module DSO21Properties
                 End If
             End If
             PublicValues.LogError(ex, "(Flow=" & Teller & ") ")
+            PropReaderClose()
 
             Update2 = False
         Finally
