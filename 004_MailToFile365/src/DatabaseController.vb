@@ -63,7 +63,7 @@ Module DatabaseController
                     pFlow &= "c"
                     If .Fields("DatumDocument").Value.ToString <> "" Then
                         pFlow &= "d"
-                        If .Fields("DatumDocument").Value.ToString = Date.MinValue.ToString Then
+                        If .Fields("DatumDocument").Value.ToString <> Date.MinValue.ToString Then
                             pFlow &= "e"
                             ' Returning here skips Update, so the edit is not saved. The Finally
                             ' block closes the recordset.
@@ -72,6 +72,8 @@ Module DatabaseController
                                 LogLog("Tijden verschillen dus geen Update-DB-Record!", CLogger.LogCommandType.StandardLog_Command)
                                 Return False
                             End If
+                        Else
+                            .Fields("DatumDocument").Value = EMailDate(EMail)
                         End If
                     Else
                         pFlow &= "g"
@@ -263,6 +265,7 @@ UPDend:
                     .Update()
                     pFlow &= "s"
                     .Close()
+                    MyRec = Nothing
                     pFlow &= "t"
                 End With
             Else
@@ -276,6 +279,7 @@ UPDend:
             LogError(ex, "UpdateRefRecord (" & pFlow & ")")
             Return False
         Finally
+            If MyRec Is Nothing = False Then MyRec.Close()
             MyRec = Nothing
         End Try
     End Function
@@ -448,6 +452,7 @@ UPDend:
                     If CM2FDB.DBPath <> DBFile Then
                         LogLog("CM2FDB.DBPath <> DBFile", CLogger.LogCommandType.StandardLog_Command)
                         pFlow &= "g"
+                        CloseDataBase()
                         CM2FDB = Nothing
                     End If
                 Catch exd As Exception
