@@ -214,6 +214,10 @@ Module EFLibrary
             Return True
         Catch ex As Exception
             If Writer IsNot Nothing Then
+                Try
+                    Writer.Close()
+                Catch
+                End Try
                 Writer = Nothing
             End If
             Return False
@@ -253,7 +257,11 @@ Module EFLibrary
             ' Mapped drives are kept per user under Network\<letter>, with the share in
             ' RemotePath. For example "z:\Mail" looks up Network\Z, passing the original path as
             ' the last argument.
-            Return GetRegistryValue(RegistryHive.CurrentUser, "Network\" & DosD, "RemotePath", strPath)
+            Dim Remote As String = GetRegistryValue(RegistryHive.CurrentUser, "Network\" & DosD, "RemotePath", strPath)
+            If Remote = strPath Then
+                Return strPath
+            End If
+            Return Remote.TrimEnd("\"c) & strPath.Substring(2)
 
         Catch ex As Exception
             LogError(ex, "GetUNC [strPath=" & strPath & "]")
