@@ -332,8 +332,8 @@ Module EmailBewerkingen
 			If Adres = "" AndAlso M2FMain.IsValidEmailFormat(Recip.Name) Then _
 				Adres = Recip.Name
 
-			If Adres = "" Then Adres = M2FMain.GetValidAddress(Recip.AddressEntry.Address)
-			If Adres = "" AndAlso M2FMain.IsValidEmailFormat(Recip.AddressEntry.Name) Then _
+			If Adres = "" AndAlso Recip.AddressEntry IsNot Nothing Then Adres = M2FMain.GetValidAddress(Recip.AddressEntry.Address)
+			If Adres = "" AndAlso Recip.AddressEntry IsNot Nothing AndAlso M2FMain.IsValidEmailFormat(Recip.AddressEntry.Name) Then _
 				Adres = Recip.AddressEntry.Name
 
 			Return Adres
@@ -353,8 +353,8 @@ Module EmailBewerkingen
 			If Adres = "" AndAlso M2FMain.IsValidEmailFormat(Recip.Name) Then _
 				Adres = Recip.Name
 
-			If Adres = "" Then Adres = M2FMain.GetValidAddress(Recip.AddressEntry.Address)
-			If Adres = "" AndAlso M2FMain.IsValidEmailFormat(Recip.AddressEntry.Name) Then _
+			If Adres = "" AndAlso Recip.AddressEntry IsNot Nothing Then Adres = M2FMain.GetValidAddress(Recip.AddressEntry.Address)
+			If Adres = "" AndAlso Recip.AddressEntry IsNot Nothing AndAlso M2FMain.IsValidEmailFormat(Recip.AddressEntry.Name) Then _
 				Adres = Recip.AddressEntry.Name
 
 			Return Adres
@@ -844,7 +844,7 @@ Module EmailBewerkingen
 				ElseIf Weergave = EMailWeergave.Adres Then
 					Flow &= "4"
 					OntWeergave = GetValidAddress(Ontvanger.Address)
-					If OntWeergave = "" Then OntWeergave = GetValidAddress(Ontvanger.AddressEntry.Address)
+					If OntWeergave = "" AndAlso Ontvanger.AddressEntry IsNot Nothing Then OntWeergave = GetValidAddress(Ontvanger.AddressEntry.Address)
 
 				ElseIf Weergave = EMailWeergave.Beide Then
 					Flow &= "5"
@@ -1461,6 +1461,7 @@ LE:
 				Dim Entries() As String = Split(cFolderValue, "*|*", , CompareMethod.Text)
 				StScr().UpdateStatus("Compressing EmailFolderConnection 1/5...")
 				For Each MailString In Entries
+					If Not MailString.Contains("*:*") Then Continue For
 					subItem = New clsLargeRegVals(Split(MailString, "*:*", , CompareMethod.Text)(0),
 												   Split(MailString, "*:*", , CompareMethod.Text)(1))
 
