@@ -162,7 +162,7 @@ Public Class ExternalFunctions
                 Return False
             End If
             ' Rejects names without a dot and names whose only dot is the first character.
-            If FullName.IndexOf(".") <= 0 Then
+            If Path.GetFileName(FullName).IndexOf(".") <= 0 Then
                 _ErrMsg = "Geen punt in FullName dus geen extensie"
                 Return False
             End If
@@ -1389,7 +1389,7 @@ Public Class ExternalFunctions
                 sWriter.Write(contents, 0, contents.Length)
             End Using
 
-            fiX.Attributes = fiX.Attributes And FileAttributes.Hidden
+            fiX.Attributes = fiX.Attributes Or FileAttributes.Hidden
             RenameToXml(fiX)
         Catch exc As Exception
             _ErrMsg = "RemoveFromXml: " & exc.Message
