@@ -481,6 +481,7 @@ Friend Module FCBewaar
             If REG.BrievenboekINI Or REG.AddProject2Subject Then
                 m2f.MySubject = RemoveFromWhere(m2f.MySubject, " Ref " & FlexVoorloop(), False)
 
+                If REG.AddProject2Subject Then ProjectSuffix = Project2Subject(m2f.ProjectDir, m2f.DirProject)
                 If (NewRefStr <> "" Or m2f.DirProject) And String.Concat(NewRefStr, ProjectSuffix).Trim() <> "" Then
                     'eerst ProjectSuffix erbij zodat dit bij shorten255 ook ingekort wordt
                     If REG.AddProject2Subject Then
@@ -635,7 +636,7 @@ Friend Module FCBewaar
             End If
 
             m2f.MyDateTime = EMailDate(m2f)
-            Dim MailDateStr As String = m2f.MyDateTime.ToString("yyyy-MM-ddThh:mm:ss")
+            Dim MailDateStr As String = m2f.MyDateTime.ToString("yyyy-MM-ddTHH:mm:ss")
 
             LogValue("EmailDate", MailDateStr)
             LogLog("So far so good")
@@ -754,8 +755,8 @@ Friend Module FCBewaar
 
             HHHTeller = 0
 
-            ' At most five attempts. Each failure is logged by the other overload.
-            While (File.Exists(File2Delete) And HHHTeller < 5)
+            ' At most Attempts attempts. Each failure is logged by the other overload.
+            While (File.Exists(File2Delete) And HHHTeller < Attempts)
                 TryDeleteFile(File2Delete, False)
                 HHHTeller = HHHTeller + 1
             End While
@@ -852,6 +853,8 @@ Friend Module FCBewaar
 
         Dim testString As String
 
+        On Error GoTo errortrap1
+
         'PR_ATTACH_CONTENT_ID
         testString = CStr(Attach.Fields(&H3712001E))
 
@@ -901,10 +904,12 @@ Friend Module FCBewaar
         LogMethodTrace("IsInLine", False)
         Exit Function
 
+errortrap1:
         Logger.ErrorR("IsInLine Error: " & Err.Description, Err.Number)
 
         IsInLine = -1
-        Resume Next
+        LogMethodTrace("IsInLine", False)
+        Exit Function
     End Function
 
     Private Function IsHTMLImage(ByVal HTMLBody As String, CID As String) As Boolean
