@@ -88,9 +88,9 @@ Module FileDirLib
             '	dann muss ein : kommen
             If Len(PathName) >= 2 Then
 
-                ' Only a lowercase letter in second place rejects the path, so "C:" and "c:" pass
+                ' Anything but a colon in second place rejects the path, so "C:" and "c:" pass
                 ' while "ab" returns "". A one-character path gives back its letter.
-                If Asc(Mid(PathName, 2, 1)) >= Asc("a") And Asc(Mid(PathName, 2, 1)) <= Asc("z") Then
+                If Mid(PathName, 2, 1) <> ":" Then
                     Return ""
                 End If
 
