@@ -493,7 +493,7 @@ ErrH:
                                                 & vbCrLf & vbCrLf _
                                                 & LAN().ResString(50, ILang.ResStringType.RSConstants, Nothing)
                                     LogValue("UserMsg", UserMsg)
-                                    Dim myAns As MsgBoxResult = MsgBox(UserMsg, vbYesNo Or vbCritical Or vbQuestion, "MailToFile")
+                                    Dim myAns As MsgBoxResult = MsgBox(UserMsg, vbYesNo Or vbQuestion, "MailToFile")
                                     If myAns = vbNo Then
                                         ' Abort is only ever set to True here, never reset, so the
                                         ' caller must start it as False.
@@ -514,7 +514,7 @@ ErrH:
                                                 & vbCrLf & vbCrLf _
                                                 & LAN().ResString(50, ILang.ResStringType.RSConstants, Nothing)
                                     LogValue("UserMsg", UserMsg)
-                                    Dim myAns As MsgBoxResult = MsgBox(UserMsg, vbYesNo Or vbCritical Or vbQuestion, "MailToFile")
+                                    Dim myAns As MsgBoxResult = MsgBox(UserMsg, vbYesNo Or vbQuestion, "MailToFile")
                                     If myAns = vbNo Then
                                         Abort = True
                                     End If
@@ -770,6 +770,7 @@ ErrH:
                             MsgBox(LAN().ResString(14, ILang.ResStringType.RSErrors, Split(vbCrLf & "%&^" & InputOpslagDir, "%&^")), MsgBoxStyle.Critical, ex.Message)
                         End If
 
+                        ErrorOccured = True
                         LogError(ex, "")
                         ' Without OnlyOneMsg a failed level is logged and the loop moves on to
                         ' deeper levels. The function still returns True.
