@@ -11,8 +11,12 @@ Module FolderManipulation
     ''' </summary>
     Public Function allocFolder(ByRef Name As String, ByRef ParentFolder As Outlook.MAPIFolder, ByRef canCreate As Boolean) As Outlook.MAPIFolder
         Try
-            Dim tmp As Outlook.MAPIFolder
-            tmp = ParentFolder.Folders(Name)
+            Dim tmp As Outlook.MAPIFolder = Nothing
+            Try
+                tmp = ParentFolder.Folders(Name)
+            Catch ex As Exception
+                tmp = Nothing
+            End Try
             If tmp Is Nothing And canCreate Then
                 tmp = ParentFolder.Folders.Add(Name) 'optional: add type. Default is olFolderInbox
             End If
@@ -51,6 +55,7 @@ Module FolderManipulation
             Return fStore.GetDefaultFolder(FolderID)
         Catch ex As Exception
             PublicValues.LogError(ex, "GetMAPIDefaultFolder")
+            ErrorRaised = True
             Return Nothing
         End Try
     End Function
@@ -119,8 +124,13 @@ Module FolderManipulation
     Friend Function GetRDOFolderFromStore(FolderType As Redemption.rdoDefaultFolders, Store_ID As String) As Redemption.RDOFolder
         Try
             For Each activeStore In M2FMain.MyStores
+                If activeStore.StoreID <> "" AndAlso activeStore.StoreID = Store_ID Then
+                    Return RDO_S.Stores(activeStore.StoreName).GetDefaultFolder(FolderType)
+                End If
+            Next
+            For Each activeStore In M2FMain.MyStores
                 ' A listed store with an empty StoreID that is the default store matches any
-                ' Store_ID. The first match in MyStores wins, and it is looked up in the RDO
+                ' Store_ID that no listed store carries. The first match in MyStores wins, and it is looked up in the RDO
                 ' session by its name.
                 If (activeStore.StoreID = "" AndAlso activeStore.IsDefaultStore) Or activeStore.StoreID = Store_ID Then
                     Return RDO_S.Stores(activeStore.StoreName).GetDefaultFolder(FolderType)
