@@ -59,9 +59,10 @@ Module INIRegistryLib
 
         Try
             ' The result is False when the key is absent or cannot be opened read-write.
-            Dim rk As RegistryKey = Registry.CurrentUser.OpenSubKey(GetSubKey(RegKey), RegistryKeyPermissionCheck.ReadWriteSubTree)
-            If rk Is Nothing Then Return False
-            Return (rk.ValueCount > 0)
+            Using rk As RegistryKey = Registry.CurrentUser.OpenSubKey(GetSubKey(RegKey), RegistryKeyPermissionCheck.ReadWriteSubTree)
+                If rk Is Nothing Then Return False
+                Return (rk.ValueCount > 0)
+            End Using
         Catch ex As Exception
             Return False
         End Try
@@ -176,11 +177,12 @@ Module INIRegistryLib
         Try
             Const SubKey As String = "Software\Microsoft\Windows\CurrentVersion\Policies\Explorer"
 
-            Dim rkv As RegistryKey = Registry.CurrentUser.OpenSubKey(SubKey)
-            If rkv Is Nothing Then Return 0
-            ' The result is 0 when the Explorer policy key or its NoDrives value is absent, or on
-            ' any error.
-            Return CInt(rkv.GetValue("NoDrives", 0))
+            Using rkv As RegistryKey = Registry.CurrentUser.OpenSubKey(SubKey)
+                If rkv Is Nothing Then Return 0
+                ' The result is 0 when the Explorer policy key or its NoDrives value is absent, or on
+                ' any error.
+                Return CInt(rkv.GetValue("NoDrives", 0))
+            End Using
 
         Catch ex As Exception
             Return 0
@@ -237,6 +239,7 @@ Module INIRegistryLib
                         rk3 = Nothing
                         Return strValue
                     End If
+                    rk3.Close()
                 End If
             Next
 
@@ -360,7 +363,7 @@ Module INIRegistryLib
                 strReturn = strReturn.Substring(0, FirstPercent) & EnvStr & strReturn.Substring(FirstPercent + SecondPercent + 2)
                 ' Collapses the doubled separator that appears when the variable's value already
                 ' ends in a backslash.
-                strReturn = strReturn.Replace("\\", "\")
+                strReturn = If(strReturn.StartsWith("\\"), "\", "") & strReturn.Replace("\\", "\")
 
                 LogValue("INIFileValue (2)", strReturn)
 
@@ -622,7 +625,10 @@ Module INIRegistryLib
     Private Function RegMRUList() As String()
 
         Try
-            Dim strList As String = Registry.CurrentUser.OpenSubKey(GetSubKey(M2FRegType.MailToFile_USER_SETTINGS), True).GetValue("MRUFolderList").ToString
+            Dim strList As String = Nothing
+            Using rkMru As RegistryKey = Registry.CurrentUser.OpenSubKey(GetSubKey(M2FRegType.MailToFile_USER_SETTINGS), True)
+                strList = rkMru.GetValue("MRUFolderList").ToString
+            End Using
 
             If strList Is Nothing OrElse strList = "" Then Return Nothing
 
