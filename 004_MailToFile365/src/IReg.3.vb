@@ -436,7 +436,7 @@ Partial Public Class IReg
             Return ClassVarFCBladeren
         End Get
         Set(ByVal value As Integer)
-            UpdateUserSetting(FCBladerenIDString, FCBladerenValueDefault, LongToBool(value).ToString)
+            UpdateUserSetting(FCBladerenIDString, FCBladerenValueDefault, CStr(value))
             ClassVarFCBladeren = value
             ValueIsKnownFCBladeren = True
         End Set
