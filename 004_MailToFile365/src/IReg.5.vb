@@ -427,7 +427,7 @@ Partial Public Class IReg
                 RootFldrValueDefault = ClassVarRootFldrValueDefault
             Catch ex As Exception
                 PublicValues.Logger.ErrorR("Property RootFldrValueDefault: " & ex.Message, ex.HResult)
-                RootFldrValueDefault = ClassVarRootKlPrValueDefault
+                RootFldrValueDefault = ClassVarRootFldrValueDefault
             End Try
         End Get
     End Property
