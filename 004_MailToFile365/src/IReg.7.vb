@@ -53,11 +53,11 @@ Partial Public Class IReg
       SSHght = ClassVarSSHght
     End Get
     Set(value As Integer)
-      ' Only the two accepted text forms are written; any other result leaves both storage and
-      ' cache unchanged.
-      Select Case Conversions.LongToBool(value).ToString()
+      ' Only the two accepted heights are written, as text that the getter reads back with
+      ' CInt; any other value leaves both storage and cache unchanged.
+      Select Case value.ToString()
         Case SSHghtValue1, SSHghtValue2
-          UpdateSetting(SSHghtIDString, SSHghtValueDefault, Conversions.LongToBool(value).ToString())
+          UpdateSetting(SSHghtIDString, SSHghtValueDefault, value.ToString())
           ClassVarSSHght = value
           ValueIsKnownSSHght = True
       End Select
@@ -132,7 +132,7 @@ Partial Public Class IReg
       MaxReceivers = ClassVarMaxReceivers
     End Get
     Set(value As Integer)
-      UpdateUserSetting(MaxReceiversIDString, MaxReceiversValueDefault, Conversions.LongToBool(value).ToString())
+      UpdateUserSetting(MaxReceiversIDString, MaxReceiversValueDefault, value.ToString())
       ClassVarMaxReceivers = value
       ValueIsKnownMaxReceivers = True
     End Set
