@@ -183,6 +183,7 @@ Module InspectorControl
                                             LogLog("Parent mail folder is outbox or drafts so parent mail dismissed")
                                             parentFound = False
                                             returnvalue = Nothing
+                                            ParentEntryID = ""
                                             Exit For
                                         End If
 
