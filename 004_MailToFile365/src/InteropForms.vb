@@ -164,7 +164,7 @@ Module InteropForms
                     If .RangeVisible And .RangeChecked Then
                         LogValue("RangeFrom", .RangeStart)
                         LogValue("RangeTill", .RangeEnd)
-                        SaveMAPIFolder(.WindowsFolderPath, BoolToLong(True), PickedFolder.FolderPath, .RangeStart, .RangeEnd)
+                        If PickedFolder IsNot Nothing Then SaveMAPIFolder(.WindowsFolderPath, BoolToLong(True), PickedFolder.FolderPath, .RangeStart, .RangeEnd)
                     Else
                         SaveMAPIFolder(.WindowsFolderPath, BoolToLong(True), "", "", "")
                     End If
@@ -628,7 +628,7 @@ L0:     Logger.ErrorR(Err.Description, Err.Number)
                 Else
                     InitDir = ConstructPath(Meta)
                 End If
-                If InitDir Like "" Then InitDir = System.Environment.GetFolderPath(System.Environment.SpecialFolder.Personal)
+                If InitDir Like "" OrElse InitDir = "\" Then InitDir = System.Environment.GetFolderPath(System.Environment.SpecialFolder.Personal)
             End If
             frmDialogs.BrowseDirTitle = LAN().ResString(54)
             frmDialogs.BrowseDirSelectedPath = InitDir
