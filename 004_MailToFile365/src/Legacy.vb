@@ -466,7 +466,6 @@ Module Legacy
                 End If
                 If CheckLength(FullName, False) Then
                     If Not UpdateFile(idObj, FullName.ToString, lAborted) Then
-                        If lAborted Then
                             LogValue("Aborted", lAborted)
                             If Not lAborted Then
                                 If REG.ContinueLegacy Then
@@ -482,7 +481,6 @@ Module Legacy
                             Else
                                 StScr.StatusToForeground()
                             End If
-                        End If
                     End If
                 Else
                     AddToLog("File Name too long: '" & FullName.ToString & "'")
@@ -911,7 +909,7 @@ Module Legacy
             Meta.FCCommon.DBRef = InputProps1.CP_DBRef
 
             If pFlexCentralDB Then
-                If Meta.FCCommon.DBRef.StartsWith(REG.Voorloop & ".") Then
+                If Meta.FCCommon.DBRef IsNot Nothing AndAlso Meta.FCCommon.DBRef.StartsWith(REG.Voorloop & ".") Then
                     Meta.FCCommon.DBRef = Meta.FCCommon.DBRef.Substring((REG.Voorloop & ".").Length)
                 End If
             End If
@@ -1219,8 +1217,9 @@ Module Legacy
             End If
 
             ' When a range is set, the root folder itself is skipped but its subfolders are still
-            ' visited. Any other skipped folder is not descended into.
-            If Recurse And (Not SkipThisSubfolder Or bIsRootFolder) Then
+            ' visited. Any other skipped folder is descended into only when it lies on the path to
+            ' the From folder.
+            If Recurse And (Not SkipThisSubfolder Or bIsRootFolder Or (m_From <> "" AndAlso (m_Root & m_From).StartsWith(GetDir(Root, True), StringComparison.OrdinalIgnoreCase))) Then
                 For Each sEntry As String In SubFolderList
                     AllItemsRecurse(sEntry, Recurse)
                     If Not Recurse Then Exit For
@@ -1365,6 +1364,10 @@ Module Legacy
             Return m_LogFileName
         Catch ex As Exception
             If m_ErrorLogFile IsNot Nothing Then
+                Try
+                    m_ErrorLogFile.Close()
+                Catch
+                End Try
                 m_ErrorLogFile = Nothing
             End If
             m_Overslaan = True
