@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Diagnostics
 
 Module LocalNetwork
 #Region "Constants"
@@ -114,22 +115,24 @@ Module LocalNetwork
             ' one argument. Drive X and \\srv\share give: use X: "\\srv\share".
             command = command & "net.exe use " & DriveLetter & ": """ & NetworkPath.Replace("""", "") & """"
             PublicValues.LogLog("EXECUTING: " & command, CLogger.LogCommandType.StandardLog_Command)
+            ' Shell does not wait here. A non-zero value is the started process; net.exe is
+            ' launched once and polled until the drive letter appears or the process has ended,
+            ' for about a minute at most.
+            returnValue = Shell(command, AppWinStyle.Hide, False)
             Do
-                ' Shell does not wait here. A non-zero value is the started process, and net.exe
-                ' is launched again on every pass until the drive letter appears, at most 5 times.
-                returnValue = Shell(command, AppWinStyle.Hide, False)
                 If returnValue = 0 Then
                     'foutsituatie
+                    Exit Do
                 Else
-                    If LogicalDriveExists(DriveLetter) Then
+                    If LogicalDriveExists(DriveLetter) OrElse NetProcessEnded(returnValue) Then
                         Exit Do
                     End If
                 End If
                 Threading.Thread.Sleep(100)
-                ' Keeps the host UI responsive during the roughly 500 ms of waiting.
+                ' Keeps the host UI responsive during the waiting.
                 System.Windows.Forms.Application.DoEvents()
                 loops += 1
-            Loop Until loops = 5
+            Loop Until loops = 600
 
             PublicValues.LogValue("TaskID", returnValue.ToString)
             PublicValues.LogValue("loops", (loops + 1).ToString)
@@ -143,6 +146,15 @@ Module LocalNetwork
             Return False
         Finally
             PublicValues.LogMethodTrace("ForceMapping", False)
+        End Try
+    End Function
+    Private Function NetProcessEnded(ProcessId As Double) As Boolean
+        Try
+            Using netProcess As Process = Process.GetProcessById(CInt(ProcessId))
+                Return netProcess.HasExited
+            End Using
+        Catch ex As Exception
+            Return True
         End Try
     End Function
     ''' <summary>
