@@ -646,7 +646,8 @@ Module M2FMain
                         myStore.AccountName = GetAccountName(.StoreAccount)
                         LogValue("  RStore.Account.Name", myStore.AccountName)
                         fase &= "f"
-                        myStore.AccountID = GetAccountID(.StoreAccount)
+                        Dim StoreAccID As Integer
+                        If Integer.TryParse(GetAccountID(.StoreAccount), StoreAccID) Then myStore.AccountID = StoreAccID
                         LogValue("  RStore.Account.ID", myStore.AccountID.ToString)
 
                         fase &= "g"
@@ -694,7 +695,7 @@ Module M2FMain
                             AddM2FStore = False
                         End If
 
-                        myStore.IsExchange = .StoreAccount.IsExchange
+                        myStore.IsExchange = .StoreAccount IsNot Nothing AndAlso .StoreAccount.IsExchange
                         LogValue("  RStore.IsExchange", myStore.IsExchange.ToString)
                         fase &= "x"
                         If myStore.IsExchange Then
