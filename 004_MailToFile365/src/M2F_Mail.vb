@@ -2345,9 +2345,9 @@ Public Class M2F_Mail
                 If RDODestFldr Is Nothing Then
                     flow &= "1"
                     LogLog("TRYCAST! (DestFlr object in Move)")
-                    ' When no RDO folder is given, the Outlook MAPIFolder is cast to RDOFolder. If
-                    ' that cast yields Nothing, RDOMail.Move gets Nothing.
-                    Return m_RDOMail.Move(TryCast(DestFldr, Redemption.RDOFolder))
+                    ' When no RDO folder is given, the Outlook MAPIFolder is converted to an
+                    ' RDOFolder through the RDO session.
+                    Return m_RDOMail.Move(RDO_S.GetRDOObjectFromOutlookObject(DestFldr))
                 Else
                     flow &= "2"
                     Return m_RDOMail.Move(RDODestFldr)
@@ -2436,7 +2436,7 @@ Public Class M2F_Mail
                         ' RDO item before saving. This changes the wrapped item itself as well as
                         ' the file. Msg files keep their own subject.
                         If Not m_IsMsgFile Then m_RDOMail.Subject = m_MySubject
-                        m_RDOMail.SaveAs(FullName, Microsoft.Office.Interop.Outlook.OlSaveAsType.olMSGUnicode)
+                        m_RDOMail.SaveAs(FullName, m_SaveAsType)
                         cz &= "t"
                     Else
                         cz &= "u"
