@@ -206,7 +206,7 @@ Friend Class MailSave
 			Return tmpVal
 		Catch ex As Exception
 			_ErrorMsg = "WriteAllSubdirs: " & ex.Message
-			CloseXmlWriter(False)
+			CloseXmlWriter(True)
 			Return False
 		Finally
 			_XmlWriter = Nothing
@@ -247,7 +247,7 @@ Friend Class MailSave
 			Return tmpVal
 		Catch ex As Exception
 			_ErrorMsg = "WriteFolderDate: " & ex.Message
-			CloseXmlWriter()
+			CloseXmlWriter(True)
 			Return False
 		Finally
 			_XmlWriter = Nothing
@@ -293,6 +293,10 @@ Friend Class MailSave
 			Return False
 		Finally
 			' The reference is dropped even after a failed close, so a close can't be retried.
+			Try
+				If _XmlWriter IsNot Nothing Then _XmlWriter.Close()
+			Catch
+			End Try
 			_XmlWriter = Nothing
 		End Try
 	End Function
