@@ -58,8 +58,8 @@ Module MailToFilePad
 			Return SetPath
 		Catch ex As Exception
 			Logger.ErrorR("UserM2FPath: " & ex.Message, ex.HResult)
-			' This fallback is neither cached nor passed through GetDir.
-			Return Environment.GetFolderPath(Environment.SpecialFolder.Personal)
+			' This fallback is not cached.
+			Return M2FLib.GetDir(Environment.GetFolderPath(Environment.SpecialFolder.Personal), True)
 		End Try
 	End Function
 
