@@ -12,6 +12,7 @@ Module ManyToFile
     Private m_LogFileName As String = ""
     Private m_Overslaan As Boolean = False
     Private m_DescDetermined As Boolean
+    Private m_SortDescending As Boolean
     Public pPeriod As Boolean
     Public pPeriodFrom As String
     Public pPeriodTill As String
@@ -59,13 +60,15 @@ Module ManyToFile
                 Aborted = False
                 ContinueSavePST = False
                 m_DescDetermined = False
+                m_SortDescending = False
                 m_ErrorLogFile = ""
                 m_Overslaan = False
                 ' The second pass runs only if the first returned True. A too-long top path, an
                 ' interruption, or a failed subtree in the first pass therefore skips everything
                 ' outside Deleted Items.
-                If RecursiveSavePSTM2F(PickedFolder, TargetDirectory, Copy, True, PickedFolder.FolderPath, RangeFrom, RangeTill, InSameDir, InSubject, InRecipients, InSender, InAttachments) Then
-                    RecursiveSavePSTM2F(PickedFolder, TargetDirectory, Copy, False, PickedFolder.FolderPath, RangeFrom, RangeTill, InSameDir, InSubject, InRecipients, InSender, InAttachments)
+                If RangePath = "" Then RangePath = PickedFolder.FolderPath
+                If RecursiveSavePSTM2F(PickedFolder, TargetDirectory, Copy, True, RangePath, RangeFrom, RangeTill, InSameDir, InSubject, InRecipients, InSender, InAttachments) Then
+                    RecursiveSavePSTM2F(PickedFolder, TargetDirectory, Copy, False, RangePath, RangeFrom, RangeTill, InSameDir, InSubject, InRecipients, InSender, InAttachments)
                 End If
 
                 StScr().Verberg()
@@ -134,7 +137,8 @@ Module ManyToFile
             Dim ItemSubject As String = ""
             Dim ErrorOnSaving As Boolean
             Dim StatusText As String = CurrentFolder.Name
-            Dim SortDescending As Boolean = False
+            Dim SortDescending As Boolean = m_SortDescending
+            Dim FolderItems As Microsoft.Office.Interop.Outlook.Items = Nothing
 
             StScr().UpdateStatus(LAN().ResString(9, ILang.ResStringType.RSCommon, StatusText) & vbCrLf &
                                LAN().ResString(10, ILang.ResStringType.RSCommon, CurrentDirectory))
@@ -188,16 +192,18 @@ Module ManyToFile
                             M2F_EmailObject = CurrentFolder.Items(1)
                             If IsEmail(M2F_EmailObject) Or IsReport(M2F_EmailObject) Or IsMeetingItem(M2F_EmailObject) Then
                                 SortDescending = Not ObjectInSentItems(M2F_EmailObject)
+                                m_SortDescending = SortDescending
                                 m_DescDetermined = True
                             End If
                             M2F_EmailObject = Nothing
                         End If
                     End If
-                    If CurrentFolder.Items.Count > 0 Then
+                    FolderItems = CurrentFolder.Items
+                    If FolderItems.Count > 0 Then
                         Try
                             ' A failed sort is logged and saving continues in the folder's
                             ' existing order.
-                            CurrentFolder.Items.Sort("[SentOn]", SortDescending)
+                            FolderItems.Sort("[SentOn]", SortDescending)
                         Catch ex As Exception
                             LogError(ex, "During 'CurrentFolder.Items.Sort('[SentOn]', Descend)'")
                         End Try
@@ -211,7 +217,7 @@ Module ManyToFile
                             If VeelToFileInterrupted Then Exit For
 
                             LogLog("Item(" & i.ToString & ")")
-                            M2F_EmailObject = NextOutlookItem(CurrentFolder, i, ItemSubject)
+                            M2F_EmailObject = NextSortedItem(FolderItems, i, ItemSubject)
 
 
                             If M2F_EmailObject Is Nothing Then
@@ -335,7 +341,7 @@ Module ManyToFile
             Dim nextDirectory As String
             Dim scnt As Integer
             If Not VeelToFileInterrupted Then
-                If CurrentFolder.Folders.Count > 0 Then
+                If pIncludeSubdirs AndAlso CurrentFolder.Folders.Count > 0 Then
 
                     ' The folders are copied into a list so they can be sorted by name before
                     ' recursing.
@@ -417,6 +423,21 @@ L0:
         Return Nothing
     End Function
 
+    Private Function NextSortedItem(ByVal FolderItems As Microsoft.Office.Interop.Outlook.Items,
+                                    ByVal ndx As Integer,
+                                    ByRef Subj As String) As Object
+        Subj = ""
+        On Error GoTo L0
+
+        Dim NewMailItem As Object
+        NewMailItem = FolderItems(ndx)
+        Subj = ObjectGetSubject(NewMailItem)
+        Return NewMailItem
+
+L0:
+        Return Nothing
+    End Function
+
     Private Function ObjectGetSubject(ByRef OLItemObject As Object) As String
         On Error GoTo L0
 
@@ -472,6 +493,10 @@ L0:
             Return m_ErrorLogFile
         Catch ex As Exception
             If m_ErrorLogManyToF IsNot Nothing Then
+                Try
+                    m_ErrorLogManyToF.Close()
+                Catch
+                End Try
                 m_ErrorLogManyToF = Nothing
             End If
             ' After any logging failure, all further messages in this run are dropped.
@@ -544,7 +569,7 @@ L0:
                 Flow &= "e"
                 Result = True
             Else
-                If mailObject.parent.EntryID = FolderManipulation.GetMAPIDefaultFolder(Microsoft.Office.Interop.Outlook.OlDefaultFolders.olFolderSentMail, CStr(mailObject.parent.EntryID), True).EntryID Then
+                If mailObject.parent.EntryID = FolderManipulation.GetMAPIDefaultFolder(Microsoft.Office.Interop.Outlook.OlDefaultFolders.olFolderSentMail, CStr(mailObject.parent.StoreID), True).EntryID Then
                     Flow &= "1"
                     Result = True
                 Else
