@@ -304,10 +304,12 @@ L0:
                 LogValue(".PictureIndex", CStr(Button_Specs.PictureIndex))
                 .PasteFace()
                 My.Computer.Clipboard.Clear()
-                If CurrentClip IsNot Nothing Then My.Computer.Clipboard.SetImage(CurrentClip)
+                Dim RestoreClip As New System.Windows.Forms.DataObject
+                If CurrentClip IsNot Nothing Then RestoreClip.SetImage(CurrentClip)
                 ' An empty saved text is not written back, so in that case the clipboard stays
                 ' cleared.
-                If Not CurrentClipText Like "" Then My.Computer.Clipboard.SetText(CurrentClipText)
+                If Not CurrentClipText Like "" Then RestoreClip.SetText(CurrentClipText)
+                If CurrentClip IsNot Nothing OrElse Not CurrentClipText Like "" Then System.Windows.Forms.Clipboard.SetDataObject(RestoreClip, True)
             End If
 			.BeginGroup = Button_Specs.BeginGroup
 			' Count already includes the new button, so a Ranking past the end places it last. For
