@@ -57,9 +57,9 @@ Public Class RibbonM2F
                         If PublicValues.MainAddIn.OLActiveIInspectors.Item(l) IsNot Nothing Then
                             If PublicValues.MainAddIn.OLActiveIInspectors.Item(l).InspectorObject.Caption = insp.Caption Then
                                 PublicValues.MainAddIn.OLActiveIInspectors.Item(l).RibbonButton_Click() : Exit Sub
-                            ElseIf PublicValues.MainAddIn.OLActiveIInspectors.Item(l).InspectorObject.Caption Like insp.Caption Then
+                            ElseIf PublicValues.MainAddIn.OLActiveIInspectors.Item(l).InspectorObject.Caption Like EscapeLike(insp.Caption) Then
                                 PublicValues.MainAddIn.OLActiveIInspectors.Item(l).RibbonButton_Click() : Exit Sub
-                            ElseIf """" & PublicValues.MainAddIn.OLActiveIInspectors.Item(l).InspectorObject.Caption & """" Like """" & insp.Caption & """" Then
+                            ElseIf """" & PublicValues.MainAddIn.OLActiveIInspectors.Item(l).InspectorObject.Caption & """" Like """" & EscapeLike(insp.Caption) & """" Then
                                 PublicValues.MainAddIn.OLActiveIInspectors.Item(l).RibbonButton_Click() : Exit Sub
                             End If
                         End If
@@ -269,6 +269,17 @@ Public Class RibbonM2F
             End If
         Next
         Return Nothing
+    End Function
+
+    Private Shared Function EscapeLike(ByVal s As String) As String
+        Dim sb As New System.Text.StringBuilder()
+        For Each c As Char In s
+            Select Case c
+                Case "["c, "*"c, "?"c, "#"c : sb.Append("["c).Append(c).Append("]"c)
+                Case Else : sb.Append(c)
+            End Select
+        Next
+        Return sb.ToString()
     End Function
 #End Region
 
