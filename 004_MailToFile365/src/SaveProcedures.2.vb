@@ -59,7 +59,7 @@ Partial Module SaveProcedures
             Dim ShortcutFolder As String = ""
 
             ' Static: the value lives across calls of this function.
-            Static BlnVraag As Boolean = False
+            Static BlnVraag As Boolean = True
             PublicValues.LogMethodTrace("M2FSingleSaveDotNET", True)
 
             With EMail
@@ -141,7 +141,7 @@ Partial Module SaveProcedures
                             If .MyAttachments(i).Status = M2F_Attachment.AttachmentSaveIO.IOWant Then
                                 For j = 0 To attachcount - 1
                                     'Attachment is to be saved
-                                    If .MyAttachments(j).Status = M2F_Attachment.AttachmentSaveIO.IOWant Then
+                                    If .MyAttachments(j) IsNot Nothing AndAlso .MyAttachments(j).Status = M2F_Attachment.AttachmentSaveIO.IOWant Then
                                         ' Names are compared case-insensitively, and both members
                                         ' of a matching pair are flagged. As a result, every copy
                                         ' of a repeated name gets a counter below, not just the
@@ -229,10 +229,11 @@ Partial Module SaveProcedures
                                 End If
 
                                 ' When the name without its extension is longer than MsgLength,
-                                ' the text before the SignOpen & "A" marker is cut. Left keeps Len
-                                ' - MsgLength + Len(extension) characters, then everything from
-                                ' the marker onwards is appended. For example, 70, 40 and 4 keep
-                                ' 34 leading characters.
+                                ' the text before the SignOpen & "A" marker is cut. Left keeps
+                                ' MsgLength + Len(extension) characters minus the length from the
+                                ' marker onwards, then everything from the marker onwards is
+                                ' appended. For example, 40, 4 and a 10-character tail keep 34
+                                ' leading characters.
                                 If Len(.MyAttachments(i).Filename) - Len(GetExtension(.MyAttachments(i).Filename)) >
                                    MsgLength Then
                                     k = CShort(InStr(.MyAttachments(i).Filename, .Settings.SignOpen & "A"))
@@ -240,8 +241,8 @@ Partial Module SaveProcedures
                                     If k > 0 Then
                                         .MyAttachments(i).Filename =
                                             Left(.MyAttachments(i).Filename,
-                                                 Len(.MyAttachments(i).Filename) - MsgLength +
-                                                 Len(GetExtension(.MyAttachments(i).Filename))) & Mid(.MyAttachments(i).Filename, k)
+                                                 Math.Max(0, MsgLength + Len(GetExtension(.MyAttachments(i).Filename)) -
+                                                 (Len(.MyAttachments(i).Filename) - k + 1))) & Mid(.MyAttachments(i).Filename, k)
                                     End If
 
                                 End If
@@ -487,7 +488,7 @@ Partial Module SaveProcedures
                 ' deletes RDO attachment i+1 (RDO is 1-based, MyAttachments is 0-based) and then
                 ' adds the zip. Working backwards keeps the lower indexes pointing at the same
                 ' attachments as MyAttachments.
-                For i = .MyAttachments.Count - 1 To 0 Step -1
+                For i = attachcount - 1 To 0 Step -1
                     If .MyAttachments(i) IsNot Nothing Then
                         If .MyAttachments(i).RenameToZip <> "" Then
                             If Not File.Exists(.MyAttachments(i).RenameToZip) Then
@@ -498,13 +499,13 @@ Partial Module SaveProcedures
                                     'delete the first placed attachment with only value the name of the new zip-file.
                                     .oRDOMail.Attachments.Item(i + 1).Delete()
                                     .oRDOMail.Attachments.Add(.MyAttachments(i).RenameToZip)
+                                    ' The zip file is deleted only after the replacement above
+                                    ' succeeded, and then the mail is saved again below.
+                                    Kill(.MyAttachments(i).RenameToZip)
+                                    shouldReconnect = True
                                 Catch ex As Exception
                                     Logger.ErrorR("Replace Attachment '" & .MyAttachments(i).RenameToZip & "' with zip!", -2)
                                 End Try
-                                ' The zip file is deleted even when the replacement above threw.
-                                ' shouldReconnect is still set, so the mail is saved again below.
-                                Kill(.MyAttachments(i).RenameToZip)
-                                shouldReconnect = True
                             End If
                         End If
 
@@ -716,6 +717,7 @@ Partial Module SaveProcedures
                                         CheckRecoveryList()
                                         SaveDirectory = GetFileName(EMail, "")
                                         StrFullName = .FilePath & SaveDirectory
+                                        saveFilename = StrFullName
                                         If blnTempDir Then
                                             StrFullName = PublicValues.pLocalTempDir & SaveDirectory
                                             Meta.FCOutput.FileName = SaveDirectory
@@ -821,8 +823,8 @@ Partial Module SaveProcedures
                                                     Not _
                                                     (MsgBox(
                                                         strError & vbCrLf & vbCrLf & StrFullName,
-                                                        MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical Or
-                                                        MsgBoxStyle.Question, My.Application.Info.Title) =
+                                                        MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical,
+                                                        My.Application.Info.Title) =
                                                      MsgBoxResult.Cancel)
                                             End If
                                         End If
