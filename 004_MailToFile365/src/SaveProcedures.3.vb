@@ -197,10 +197,10 @@ Partial Module SaveProcedures
 		' Old Filename is the complete file path+file.
 		' Eliminate possible case differences, but it must be the same path, file, and extension!
 
-		If Mid$(Name1, Len(Name1) - 3, 1) Like "." And Mid$(Name2, Len(Name2) - 3, 1) Like "." Then
+		If Len(Name1) >= 4 AndAlso Len(Name2) >= 4 AndAlso Mid$(Name1, Len(Name1) - 3, 1) Like "." AndAlso Mid$(Name2, Len(Name2) - 3, 1) Like "." Then
 			Dim n0 As String = LCase(Left$(Name1, Len(Name1) - 4))
 			Dim n1 As String = LCase(Left$(Name2, Len(Name2) - 4))
-			Return n0 = n1
+			Return n0 = n1 AndAlso LCase(Right$(Name1, 4)) = LCase(Right$(Name2, 4))
 		End If
 		Return LCase(Name1) = LCase(Name2)
 	End Function
@@ -256,8 +256,8 @@ Partial Module SaveProcedures
 	End Function
 
 	Private Function InFolder(ByRef FolderObj As MAPIFolder, ByRef IDValue As Integer) As Boolean
-		For Each itm As Microsoft.Office.Interop.Outlook.MailItem In FolderObj.Items
-			If UserPropsModule.OLMail_getID(itm) = IDValue Then Return True
+		For Each itm As Object In FolderObj.Items
+			If TypeOf itm Is Microsoft.Office.Interop.Outlook.MailItem AndAlso UserPropsModule.OLMail_getID(CType(itm, Microsoft.Office.Interop.Outlook.MailItem)) = IDValue Then Return True
 		Next
 		Return False
 	End Function
