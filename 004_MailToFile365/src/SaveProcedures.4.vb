@@ -240,20 +240,20 @@ Partial Module SaveProcedures
         FullAddress = ""
 
         For ii As Short = LBound(aStr) To UBound(aStr)
-          FullAddress &= aStr(ii)
+          Dim PartAddress As String = aStr(ii)
           ' Recipient lookup needs the RDO mail, so for .msg files the bare names are returned.
           If Not M2FMail.IsMsgFile AndAlso M2FMail.oRDOMail IsNot Nothing Then
             With M2FMail.oRDOMail.Recipients
               Dim aCount As Short = .Count
               For jj As Short = 1 To aCount
-                If StrComp(.Item(jj).Name, FullAddress, vbTextCompare) = 0 Then
-                  FullAddress = JoinM2F(.Item(jj).Name, M2FMain.GetValidAddress(.Item(jj).Address))
+                If StrComp(.Item(jj).Name, Trim(PartAddress), vbTextCompare) = 0 Then
+                  PartAddress = JoinM2F(.Item(jj).Name, M2FMain.GetValidAddress(.Item(jj).Address))
                   Exit For
                 End If
               Next
             End With
           End If
-          FullAddress &= ", "
+          FullAddress &= PartAddress & ", "
         Next
         ' Removes the ", " added after the last part.
         FullAddress = Left(FullAddress, Len(FullAddress) - 2)
