@@ -201,7 +201,8 @@ err_:
             Dim NewName As String = Left(FullName, FullName.Length - ("msg".Length)) & "msg"
             LogValue("NewName", NewName)
             If RenameOnly Then
-                Return CType(NewName, Boolean)
+                FullName = NewName
+                Return True
             End If
 
             ' An existing target counts as success. Nothing is moved, and FullName keeps the old
@@ -339,7 +340,6 @@ err_:
                     Else
                         fname = filename
                     End If
-                    fname = filename
                     HTML = HTML & "<p><a href=""" & filename & """>" & fname & "</a></p>" & vbCr
                     HTMLOk = True
                 End If
@@ -458,7 +458,7 @@ Error_Renamed:
             Else
                 ' Matching includes the delimiter, so an entry that is only a prefix of another is
                 ' not taken as a duplicate.
-                If arr.StartsWith(newFile & del) Or arr.EndsWith(del & newFile) Then Exit Sub
+                If arr = newFile Or arr.StartsWith(newFile & del) Or arr.EndsWith(del & newFile) Then Exit Sub
                 If InStr(1, arr, del & newFile & del, vbTextCompare) > 0 Then Exit Sub
                 arr = arr & del & newFile
                 SetM2FRegValue(M2FRegType.MailToFile_USER_SETTINGS, "TempMsgFiles", arr, RegistryValueKind.String)
@@ -476,9 +476,10 @@ Error_Renamed:
             theBytes = Encoding.UTF8.GetBytes(FromFile)
             ' FileMode.Append creates ToFile when it is absent and otherwise writes at the end. No
             ' line break is added.
-            Dim fs As New FileStream(ToFile, FileMode.Append) ' creating the new text file, and writing the file path as the first line.
-            fs.Write(theBytes, 0, theBytes.Length)
-            fs.Close()
+            Using fs As New FileStream(ToFile, FileMode.Append) ' creating the new text file, and writing the file path as the first line.
+                fs.Write(theBytes, 0, theBytes.Length)
+                fs.Close()
+            End Using
             Return True
         Catch ex As System.IO.IOException
             LogError(ex, "CopyAFile")
