@@ -16,6 +16,7 @@ Partial Module SaveProcedures
     ''' </summary>
     Public Function M2FSave(ByRef Meta As FCMeta, ByRef MyItem As M2F_Mail, Optional ByRef blnReadOnly As Boolean = True, Optional bMsg As Boolean = True) As Boolean
         Dim ReturnOK As Boolean = False
+        Dim bBusySet As Boolean = False
         ' Each step appends a letter, and the Finally block logs the string so the path taken is
         ' visible in the trace.
         Dim myFlow As String = "a"
@@ -98,6 +99,7 @@ Partial Module SaveProcedures
                 myFlow &= "7"
                 ' This flag is set around the save and the move and reset afterwards.
                 PublicValues.MailToFileBezig = True
+                bBusySet = True
                 LogMailInfo(MyItem)
                 myFlow &= "8"
 
@@ -118,6 +120,7 @@ Partial Module SaveProcedures
             Return ReturnOK
         Finally
 
+            If bBusySet Then PublicValues.MailToFileBezig = False
             PublicValues.LogMethodTrace("M2FSave (flow=" & myFlow & ")", False)
         End Try
 
@@ -269,6 +272,7 @@ Partial Module SaveProcedures
                             If strSourceTargetPair(1).Length > 240 Then
                                 myFlow &= "5"
                                 strSourceTargetPair(1) = M2FLib.FixMsgFileLength(strSourceTargetPair(1))
+                                targetfile = New System.IO.FileInfo(strSourceTargetPair(1))
                             End If
                             ' An existing target is kept as it is. Only the temp copy is removed,
                             ' so a retry never overwrites a file that already reached its
@@ -279,7 +283,7 @@ Partial Module SaveProcedures
                                     ' Any move that ends in Continue For below leaves its temp
                                     ' file in place. That pair is still dropped from the list when
                                     ' TempMsgFiles is cleared after the loop.
-                                    If Not targetfile.Attributes = FileAttributes.Archive Or 1 Then
+                                    If Not targetfile.Attributes = (FileAttributes.Archive Or FileAttributes.ReadOnly) Then
                                         LogLog("Changing target file attributes from " & targetfile.Attributes.ToString & " to " & (FileAttributes.ReadOnly Or FileAttributes.Archive).ToString, LogCommandType.StandardLog_Command)
                                         targetfile.Attributes = (FileAttributes.ReadOnly Or FileAttributes.Archive)
                                     End If
