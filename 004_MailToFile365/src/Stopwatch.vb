@@ -2,12 +2,12 @@ Public Class StopWatch
     Private mlngStart As Integer
 
     Public Sub StartTimer()
-        ' Stores only the millisecond component of the current time, 0 to 999.
-        mlngStart = DateAndTime.Now.Millisecond
+        ' Stores the system tick count in milliseconds.
+        mlngStart = Environment.TickCount
     End Sub
 
     Public Function Elapsed() As Integer
-        Dim ss = (DateAndTime.Now.Millisecond - mlngStart)
+        Dim ss = CInt((CLng(Environment.TickCount) - mlngStart) And &HFFFFFFFFL)
         Return ss
     End Function
 
