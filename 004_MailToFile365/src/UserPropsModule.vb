@@ -437,7 +437,7 @@ Module UserPropsModule
     ''' Reads the per-user counter, stores it plus one and returns that same value, so the stored
     ''' counter always equals the last number issued. For example, a counter of 41 becomes 42 and 42
     ''' is returned. If that fails, the registry value is read directly (default "0") and returned
-    ''' unchanged, without being incremented.
+    ''' plus one, without being written back.
     ''' </summary>
     Friend Function nextID() As Integer
         Try
@@ -450,7 +450,7 @@ Module UserPropsModule
         Catch ex As Exception
             ' This fallback does not write the counter back, so the value returned here is not
             ' reserved.
-            nextID = CInt(LocalNetwork.GetRegKeyValue("Software\MailToFile\USER_SETTINGS", "EmailCounter", LocalNetwork.HKeys_Enum.CURRENT_USER, "0"))
+            nextID = CInt(LocalNetwork.GetRegKeyValue("Software\MailToFile\USER_SETTINGS", "EmailCounter", LocalNetwork.HKeys_Enum.CURRENT_USER, "0")) + 1
         End Try
 
     End Function
