@@ -52,6 +52,9 @@ Module WindowAPICalls
     <DllImport("Kernel32.dll", EntryPoint:="FormatMessageW", CharSet:=CharSet.Unicode, SetLastError:=True, CallingConvention:=CallingConvention.StdCall)>
     Public Function FormatMessage(ByVal dwFlags As Integer, ByRef lpSource As IntPtr, ByVal dwMessageId As Integer, ByVal dwLanguageId As Integer, ByRef lpBuffer As String, ByVal nSize As Integer, ByRef Arguments As IntPtr) As Integer
     End Function
+    <DllImport("Kernel32.dll", EntryPoint:="FormatMessageW", CharSet:=CharSet.Unicode, SetLastError:=True)>
+    Private Function FormatMessageText(ByVal dwFlags As Integer, ByVal lpSource As IntPtr, ByVal dwMessageId As Integer, ByVal dwLanguageId As Integer, ByVal lpBuffer As StringBuilder, ByVal nSize As Integer, ByVal Arguments As IntPtr) As Integer
+    End Function
     Private Declare Function GetLastError Lib "kernel32" () As Integer
     Private Declare Function IsWow64Process Lib "kernel32" (ByVal hProcess As Integer, ByRef Wow64Process As Integer) As Integer
     <DllImport("kernel32")>
@@ -75,10 +78,10 @@ Module WindowAPICalls
         lCurWnd = APIs.FindWindow(vbNullString, vbNullString)
         Do While lCurWnd <> 0
             ' get the window's text
-            sTemp = sTemp.PadRight(APIs.GetWindowTextLength(lCurWnd) + 1, Chr(0))
-            GetWindowText(lCurWnd, sTemp, Len(sTemp))
-            ' Drops the final character, which is the slot reserved for the terminator.
-            sTemp = Left(sTemp, sTemp.Length - 1)
+            Dim sbTemp As New StringBuilder(APIs.GetWindowTextLength(lCurWnd) + 1)
+            APIs.GetWindowText(CInt(lCurWnd), sbTemp, sbTemp.Capacity)
+            ' The buffer keeps one slot for the terminator, which ToString leaves out.
+            sTemp = sbTemp.ToString
             'save the handle if its a match
             If InStr(1, sTemp, sCaption, vbBinaryCompare) > 0 Then
                 GetHandleFromPartialCaption = True
@@ -686,9 +689,10 @@ ErrorHandler:
         'Geeft de laatste fout terug
         Dim RetString As String
         RetString = Space(200)
-        ' The nSize of 200 must stay equal to the length of the Space(200) buffer. The returned
-        ' text keeps the buffer's padding.
-        FormatMessage(FORMAT_MESSAGE_FROM_SYSTEM, Nothing, GetLastError(), LANG_NEUTRAL, RetString, 200, Nothing)
+        ' The nSize of 200 must stay equal to the capacity of the buffer.
+        Dim RetBuf As New StringBuilder(200)
+        FormatMessageText(FORMAT_MESSAGE_FROM_SYSTEM, IntPtr.Zero, Marshal.GetLastWin32Error(), LANG_NEUTRAL, RetBuf, 200, IntPtr.Zero)
+        RetString = RetBuf.ToString
         APIError = RetString
     End Function
     Public Function DestroyInspector(ByRef hWnd As Integer) As Boolean
@@ -701,8 +705,10 @@ ErrorHandler:
         Dim sError As String
         sError = Space(200)
 
-        ' Same buffer rule as in APIError: the 200 passed here must match Space(200).
-        FormatMessage(FORMAT_MESSAGE_FROM_SYSTEM, Nothing, GetLastError(), LANG_NEUTRAL, sError, 200, Nothing)
+        ' Same buffer rule as in APIError: the 200 passed here must match the buffer capacity.
+        Dim ErrBuf As New StringBuilder(200)
+        FormatMessageText(FORMAT_MESSAGE_FROM_SYSTEM, IntPtr.Zero, Marshal.GetLastWin32Error(), LANG_NEUTRAL, ErrBuf, 200, IntPtr.Zero)
+        sError = ErrBuf.ToString
         MsgBox(sError, vbExclamation, "MailToFile")
 
     End Sub
@@ -753,10 +759,10 @@ ErrorHandler:
         '===============================================================================================================
         Dim OUT As Integer
         ' GetCurrentProcess gives a pseudo-handle for this process. IsWow64Process reports True
-        ' only for a 32-bit process running on 64-bit Windows, so a 64-bit process returns False
-        ' here.
+        ' only for a 32-bit process running on 64-bit Windows, so a 64-bit process is recognised
+        ' by its pointer size instead.
         IsWow64Process(GetCurrentProcess(), OUT)
-        Return OUT <> 0
+        Return IntPtr.Size = 8 OrElse OUT <> 0
     End Function
     Friend Function SearchForWindow(ByVal searchWildCard As String, Optional ByVal MatchCase As Boolean = False) As String
         Debug.Print("SearchForWindow: " & searchWildCard)
