@@ -301,6 +301,7 @@ Public Class clsInteractor
             f &= "k"
             If m_UseEasy And m_IsFullLic Then
                 cboSaveIn.Text = GetDir(m_FolderPrevious, True)
+                If cboSaveIn.Text <> "" Then m_SavePath = cboSaveIn.Text
             End If
 
             'Set initial savepath for attachments
@@ -527,8 +528,8 @@ Public Class clsInteractor
             btnSaveAttDirParent.Visible = m_ReplyForward And m_AttachmentFolders
             ' The NamesChange setter also sets these two controls' visibility. Whichever setter
             ' runs last decides it.
-            chkNameParent.Visible = m_ReplyForward And m_AttachmentFolders
-            txtNameParent.Visible = m_ReplyForward And m_AttachmentFolders
+            chkNameParent.Visible = m_ReplyForward And m_NamesChange
+            txtNameParent.Visible = m_ReplyForward And m_NamesChange
             chkPrintMailParent.Visible = m_ReplyForward
             lblSubject.Visible = Not m_ReplyForward
             pbxLine.Visible = m_ReplyForward
