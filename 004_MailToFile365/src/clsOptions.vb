@@ -81,8 +81,10 @@ Public Class clsOptions
                     M2FMain.RemoveMailToFileStore()
                 End If
 
+            Else
+                Exit Sub
             End If
-            ' This is also reached when CheckValues fails, so the dialog closes either way.
+            ' This is only reached after the options were saved; a failed check leaves the dialog open.
             Close()
         Catch ex As Exception
             ' An exception thrown before the first Close leaves the dialog open, and the message
