@@ -253,10 +253,11 @@ Public Class frmDragDrop
       PathSrc = Me.cboSaveIn.Text
       ' Empty text leaves m_Save unchanged; DragEnter reports the empty case instead.
       If (PathSrc = "") Then Exit Sub
-      ' m_Save changes here only for a missing directory; an existing directory leaves it as it
-      ' was.
+      ' m_Save is set on every validation; an existing directory sets it true.
       If Not System.IO.Directory.Exists(PathSrc) Then
         m_Save = WillBePathNET(PathSrc, "", "") 'Text can be adapted by function!
+      Else
+        m_Save = True
       End If
       If m_Save Then
         If (PathSrc <> cboSaveIn.Text) Then
@@ -597,7 +598,7 @@ Public Class frmDragDrop
           ' itself.
           .DropDownWidth = j
         Catch ex As Exception
-          LogError("Error assigning Drag n Drop Combo.DropDownWidth: " & ex.Message, CInt("MRUFolderList"))
+          LogError(ex, "Error assigning Drag n Drop Combo.DropDownWidth (MRUFolderList)")
         End Try
 
       End With
