@@ -268,7 +268,8 @@ Friend Class IExplorer
             If FOInstances.Count = 0 Then FOInstances.Add(New IFileOpen)
             FOInstances.Item(0).RunFileOpen()
         Catch ex As System.Exception
-            ' Errors here are dropped without being logged.
+            ' Errors here are logged.
+            LogError(ex, "FileOpen")
             Exit Sub
         End Try
     End Sub
