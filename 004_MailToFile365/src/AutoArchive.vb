@@ -590,7 +590,7 @@ Module AutoArchive
             Dim startInfo As New ProcessStartInfo(FolderName & FileName)
             startInfo.UseShellExecute = True
             ' Otherwise the file opens with the shell's default handler for its type.
-            System.Diagnostics.Process.Start(startInfo)
+            System.Diagnostics.Process.Start(startInfo)?.Dispose()
 
             Return True
         Catch ex As Exception
