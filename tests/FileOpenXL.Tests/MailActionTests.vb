@@ -101,6 +101,7 @@ Public Class MailActionTests
         Mail.Msg(Box, "b.msg", "Lunch", "bob@example.org", "y")
         Mail.Msg(Box, "c.msg", "Holiday", "carol@example.org", "z")
         Dim Other = Mail.Folder("Other")
+        Mail.Msg(Other, "a.msg", "Invoice", "alice@example.org", "x")
         Mail.MailToFileSetting("SaveXml", "True")
         StartIn(Box)
         SelectRow("Invoice", "Lunch")
@@ -110,6 +111,7 @@ Public Class MailActionTests
         End Using
 
         Assert.False(File.Exists(Path.Combine(Box, "a.msg")))
+        Assert.Equal("Invoice", MsgLib.ReadSingleFile(Path.Combine(Other, "a.msg")).Title)
         Assert.Equal("Lunch", MsgLib.ReadSingleFile(Path.Combine(Other, "b.msg")).Title)
         Assert.True(File.Exists(Path.Combine(Other, "a.m2fxml")))
         Assert.Equal({"Holiday"}, Column(Screen, "mi_Title"))
@@ -151,6 +153,19 @@ Public Class MailActionTests
         Assert.Equal("Paid invoice[2026-12-01 10-00-00].msg", Path.GetFileName(Renamed.Replace("\", "/")))
         Assert.Equal("Paid invoice", MsgLib.ReadSingleFile(Renamed).Title)
         Assert.True(File.Exists(Path.Combine(Box, "renamed.m2fxml")))
+    End Sub
+
+    ' A file that already has the m2f extension keeps its data, and with a reference but no
+    ' " Ref " in the name the part from the first "[" stays.
+    <Fact>
+    Public Sub RenameKeepsAnM2fFileAndTheNameWithoutReference()
+        Dim M2f = Mail.Msg(Box, "a.m2f", "Invoice", "alice@example.org", "x")
+        Dim Dt = "", Er = ""
+        Assert.True(Library.ModifyTitleProp(M2f, "Paid", Dt, Er), Er)
+        Assert.Equal("Paid", MsgLib.ReadSingleFile(M2f).Title)
+
+        Dim Msg = Mail.Msg(Box, "Invoice [2026-12-01 10-00-00].msg", "Invoice", "alice@example.org", "x")
+        Assert.Equal("Paid[2026-12-01 10-00-00].msg", Path.GetFileName(Library.GetProposedName(Msg, "Paid", 7, "D1", Er).Replace("\", "/")))
     End Sub
 
     <Fact>

@@ -86,12 +86,13 @@ Public Class StartAndBrowseTests
     Public Sub DefaultFolderListsItsMsgFilesFromTheirProperties()
         Mail.Msg(Box, "a.msg", "Invoice March", "alice@example.org", "Please pay.", , "invoice.pdf")
         Mail.Msg(Box, "b.msg", "Lunch", "bob@example.org", "Lunch at noon?")
+        Mail.Msg(Box, "c.msg", "Odd", "carol@example.org", "A mail ID with no space.", "2026-12-01T10-00-00Z")
         Mail.MailToFileSetting("DefaultDirectory1", Box)
 
         Dim Screen = Start()
 
         Assert.EndsWith("Mail", Screen.tv.SelectedNode.Text)
-        Assert.Equal({"Invoice March", "Lunch"}, Column(Screen, "mi_Title").OrderBy(Function(t) t))
+        Assert.Equal({"Invoice March", "Lunch", "Odd"}, Column(Screen, "mi_Title").OrderBy(Function(t) t))
         Assert.Contains("alice@example.org", Column(Screen, "mi_From"))
     End Sub
 

@@ -64,6 +64,20 @@ Public Class DatabaseRegisterTests
         Assert.True(DatabaseController.IsErrorStatus())
     End Sub
 
+    ' What is stored for a mail reads back as written: a reference without a year prefix, and
+    ' the save information behind the archive number.
+    <Fact>
+    Public Sub AReferenceAndTheSaveInformationReadBackAsWritten()
+        Assert.Equal("1234", Conversions.StrToTPBI_M2F("1234").Referentie)
+        Assert.Equal("1234", Conversions.StrToTPBI_M2F("24.1234").Referentie)
+
+        Dim Mail As M2F_Mail = FiledMail(OlDefaultFolders.olFolderInbox)
+        Mail.FileTitle = "Offer 12"
+        Dim Info As M2F_Mail.SaveInformation = Conversions.Str2SaveInformation(Conversions.SaveInformation2Str(Mail))
+        Assert.Equal("Offer 12", Info.Data.FileTitle)
+        Assert.NotNull(Info.Data.Receivers)
+    End Sub
+
     Public Overrides Sub Dispose()
         DatabaseController.CloseDataBase()
         DatabaseController.ResetDBStatus()

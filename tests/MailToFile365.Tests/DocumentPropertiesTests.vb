@@ -24,6 +24,15 @@ Public Class DocumentPropertiesTests
         Assert.Equal("0001", Back.CP_MailID)
     End Sub
 
+    ' Every recipient of a mail to several people gets its address in the filed To.
+    <Fact>
+    Public Sub EveryToRecipientGetsItsAddress()
+        Dim Item = CType(Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderInbox).Items(1), MailItem)
+        Item.To = "Me <me@firma.nl>; Anna Smit <anna@klant.nl>"
+        Item.Save()
+        Assert.Equal("Me (me@firma.nl), Anna Smit (anna@klant.nl)", SaveProcedures.GetToFormat(FiledMail(OlDefaultFolders.olFolderInbox)))
+    End Sub
+
     Public Overrides Sub Dispose()
         If File.Exists(Filed) Then
             File.SetAttributes(Filed, FileAttributes.Normal)

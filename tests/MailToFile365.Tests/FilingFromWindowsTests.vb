@@ -75,6 +75,30 @@ Public Class FilingFromWindowsTests
         Assert.Equal({"Order 22", "Order 23", "Order 24"}, FiledFiles().Select(Function(F) F.Substring(0, 8)))
     End Sub
 
+    ' A folder typed wrong and then right: the pad files into the right one.
+    <Fact>
+    Public Sub ThePadFilesAfterAWrongFolderWasCorrected()
+        Dim Mail As Object = Deliver("Order 26")
+        Call New RibbonM2F().R_Action(New FromTheRibbon.RibbonButton("M2F_Drop"))
+        Dim Pad As frmDragDrop = InteropForms.frmDragNDrop
+        Dim Validate As MethodInfo = GetType(Control).GetMethod("OnValidating", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Try
+            Answering(Nothing, Sub()
+                                   Pad.cboSaveIn.Text = Target & "-missing"
+                                   Validate.Invoke(Pad.cboSaveIn, {New System.ComponentModel.CancelEventArgs()})
+                               End Sub, "No")
+            Pad.cboSaveIn.Text = Target
+            Validate.Invoke(Pad.cboSaveIn, {New System.ComponentModel.CancelEventArgs()})
+            Explorer.ClearSelection()
+            Explorer.AddToSelection(Mail)
+            Dim Drop As New DragEventArgs(New DataObject(DataFormats.StringFormat, "Order"), 0, 0, 0, DragDropEffects.All, DragDropEffects.All)
+            Answering(Nothing, Sub() GetType(Control).GetMethod("OnDragDrop", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Pad.lblDrop, {Drop}))
+        Finally
+            Pad.Close()
+        End Try
+        Assert.Equal({"Order 26"}, FiledFiles().Select(Function(F) F.Substring(0, 8)))
+    End Sub
+
     ' With the database register on, the filed mail gets a record that points at its file.
     <Fact>
     Public Sub WithTheRegisterOnTheFiledMailGetsARecord()

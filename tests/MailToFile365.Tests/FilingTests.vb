@@ -165,6 +165,8 @@ Public Class FilingTests
     <Fact>
     Public Sub TheSelectedMailIsFiledWhereTheDialogSays()
         Dim Mail As Object = Deliver("Order 7")
+        ' A folder connection of an earlier version, its list ending in the separator.
+        INIRegistryLib.SetM2FRegValue(INIRegistryLib.M2FRegType.MailToFile_USER_SETTINGS, "EmailFolderConnection", "piet@klant.nl*:*" & Target & "*|*", Microsoft.Win32.RegistryValueKind.String)
         FileSelection(SaveIn(Target), Mail)
 
         Assert.Equal("", String.Join(";", Shown))
@@ -182,6 +184,7 @@ Public Class FilingTests
         Assert.Equal(2, Inbox.Items.Count)
         Assert.Equal(">]", Mail.UserProperties(UserPropsModule.UserProp_ArchOK()).Value)
         Assert.True(Mail.UserProperties(UserPropsModule.UserProp_ArchNr()).Value > 0)
+        Assert.StartsWith("piet@klant.nl*", CStr(INIRegistryLib.GetM2FRegValue(INIRegistryLib.M2FRegType.MailToFile_USER_SETTINGS, "EmailFolder", "")))
     End Sub
 
     <Fact>

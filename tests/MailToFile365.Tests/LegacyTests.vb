@@ -36,4 +36,22 @@ Public Class LegacyTests
                      Directory.GetFiles(Path.Combine(Filed, "Klant")).Select(Function(F) Path.GetFileName(F)))
         Assert.Equal({"old-2 [»Piet Jansen][2024-05-01 10.00.00].msg"}, Directory.GetFiles(Filed).Select(Function(F) Path.GetFileName(F)))
     End Sub
+    ' A start folder (LegacyDirFrom) two levels below the chosen folder is reached and its mail named.
+    <Fact>
+    Public Sub AStartFolderTwoLevelsDownIsReached()
+        Directory.CreateDirectory(Path.Combine(Filed, "Klant", "2024"))
+        Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderInbox).Items(1).SaveAs(Path.Combine(Filed, "Klant", "2024", "Offer 12.msg"), OlSaveAsType.olMSG)
+        INIRegistryLib.SetM2FRegValue(INIRegistryLib.M2FRegType.MailToFile_SETTINGS, "LegacyDirFrom", "/Klant\/2024")
+        PublicValues.DestroyStScr()
+        Click("M2F_Leg", Answer("OK"),
+              Use(Of clsLecagy)(Sub(Form)
+                                    Form.txtWindowsFolder.Text = Filed
+                                    Form.chkSubdirs.Checked = True
+                                    Form.btnOK.PerformClick()
+                                End Sub),
+              Answer("Yes"))
+        Assert.Equal("", String.Join(" | ", Unexpected))
+        Assert.Equal({"Offer 12 [«piet@klant.nl][2024-05-01 10.00.00].msg"},
+                     Directory.GetFiles(Path.Combine(Filed, "Klant", "2024")).Select(Function(F) Path.GetFileName(F)))
+    End Sub
 End Class

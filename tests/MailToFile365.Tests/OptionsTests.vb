@@ -75,4 +75,18 @@ Public Class OptionsTests
         Assert.False(LanReg.REG().UsePrefix)
         Assert.Equal("", LanReg.REG().PrefixDate)
     End Sub
+
+    ' OK with a folder that doesn't exist keeps the screen open, so the other changes aren't lost.
+    <Fact>
+    Public Sub AFolderThatIsNoFolderKeepsTheScreenOpen()
+        Dim StillOpen As Boolean = False
+        Assert.True(RunScreen(Sub(Screen)
+                                  Screen.cboDirs.SelectedIndex = 3
+                                  Screen.txtPath.Text = "Q:\nowhere\at all"
+                                  Screen.btnOK.PerformClick()
+                                  StillOpen = Screen.Visible
+                                  Screen.btnCancel.PerformClick()
+                              End Sub))
+        Assert.True(StillOpen)
+    End Sub
 End Class
