@@ -1,7 +1,7 @@
 Imports Microsoft.Win32
 Imports FileOpenXL
 
-' F6-F14: what the menus do with the selected filed mail, through MainScreen's own handlers, on
+' What the menus do with the selected filed mail, through MainScreen's own handlers, on
 ' filed mail the test makes. Modal windows are answered by Answers.
 Public Class MailActionTests
     Implements IDisposable

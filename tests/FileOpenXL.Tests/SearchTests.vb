@@ -1,7 +1,7 @@
 Imports Microsoft.Win32
 Imports FileOpenXL
 
-' F15-F18: the Find dialog over a folder and its subfolders, filtering the rows, finding text in
+' The Find dialog over a folder and its subfolders, filtering the rows, finding text in
 ' the previewed body, and the About box, through MainScreen's own handlers.
 Public Class SearchTests
     Implements IDisposable

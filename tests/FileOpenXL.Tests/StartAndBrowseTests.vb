@@ -1,7 +1,7 @@
 Imports Microsoft.Win32
 Imports FileOpenXL
 
-' F1-F5 and F19: FileOpenXL's start, browsing, going to a folder, preview, sort and exit, through
+' FileOpenXL's start, browsing, going to a folder, preview, sort and exit, through
 ' MainScreen's default instance and its own handlers, on filed mail the test makes.
 Public Class StartAndBrowseTests
     Implements IDisposable

@@ -5,7 +5,7 @@ Imports DocumentFormat.OpenXml.Wordprocessing
 Imports MailToFile365
 Imports Microsoft.Office.Interop.Outlook
 
-' M8: auto-archive rules. A rule names an Outlook folder, a rule document (a Word table: under a
+' Auto-archive rules. A rule names an Outlook folder, a rule document (a Word table: under a
 ' header row one line per archive rule, with the words the subject, recipients, sender and
 ' attachments must hold, the folder to file into and whether to delete) and a schedule. The
 ' button shows only for the Auto Archive edition (131072); these tests start behind that check.

@@ -2,7 +2,7 @@ Imports System.IO
 Imports MailToFile365
 Imports Microsoft.Win32
 
-' M14: the add-in's settings saved to a .reg file and put back from it (clsBackup).
+' The add-in's settings saved to a .reg file and put back from it (clsBackup).
 Public Class BackupTests
     Inherits FromTheRibbon
 

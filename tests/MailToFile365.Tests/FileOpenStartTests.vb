@@ -2,7 +2,7 @@ Imports System.IO
 Imports MailToFile365
 Imports Microsoft.Win32
 
-' M11: the Open button starts FileOpenXL from the path the setting FileOpenXL names. Here that is
+' The Open button starts FileOpenXL from the path the setting FileOpenXL names. Here that is
 ' a small program of the test's own that leaves a mark when it runs.
 Public Class FileOpenStartTests
     Inherits FromTheRibbon

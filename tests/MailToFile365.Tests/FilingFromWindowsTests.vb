@@ -5,8 +5,8 @@ Imports MailToFile365
 Imports Microsoft.Office.Interop.Access.Dao
 Imports Microsoft.Office.Interop.Outlook
 
-' Filing from an open mail (M3), on send (M4) and from the drag-and-drop pad (M5); the database
-' register of filed mail (M15).
+' Filing from an open mail, on send and from the drag-and-drop pad; the database
+' register of filed mail.
 Public Class FilingFromWindowsTests
     Inherits Filing
 

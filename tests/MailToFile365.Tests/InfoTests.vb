@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports MailToFile365
 
-' M10: the info screen, the licence text it opens from the add-in's folder, and registration,
+' The info screen, the licence text it opens from the add-in's folder, and registration,
 ' which the licence component refuses: the edition stays Demo.
 Public Class InfoTests
     Inherits FromTheRibbon

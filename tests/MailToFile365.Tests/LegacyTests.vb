@@ -2,7 +2,7 @@ Imports System.IO
 Imports MailToFile365
 Imports Microsoft.Office.Interop.Outlook
 
-' M7: Legacy takes in mail filed earlier (.msg files in a Windows folder, subfolders included) and
+' Legacy takes in mail filed earlier (.msg files in a Windows folder, subfolders included) and
 ' gives each the name filing gives it: received mail after its sender, sent mail after its recipient.
 Public Class LegacyTests
     Inherits FromTheRibbon

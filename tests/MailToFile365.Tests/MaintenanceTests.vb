@@ -2,7 +2,7 @@ Imports System.Windows.Forms
 Imports MailToFile365
 Imports Microsoft.Win32
 
-' M13: maintenance asks for the maintenance password before it offers to switch debug mode; the
+' Maintenance asks for the maintenance password before it offers to switch debug mode; the
 ' add-in knows no password, so every entry is refused and debug mode stays as it is.
 Public Class MaintenanceTests
     Inherits FromTheRibbon

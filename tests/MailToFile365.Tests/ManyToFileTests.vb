@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Windows.Forms
 Imports MailToFile365
 
-' M6: ManyToFile files every mail of an Outlook folder into a Windows folder.
+' ManyToFile files every mail of an Outlook folder into a Windows folder.
 Public Class ManyToFileTests
     Inherits FromTheRibbon
 

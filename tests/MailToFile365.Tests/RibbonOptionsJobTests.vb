@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 Imports MailToFile365
 
-' M9 from the ribbon: the Options screen shows the settings, and what is chosen there is what it
+' From the ribbon: the Options screen shows the settings, and what is chosen there is what it
 ' shows at the next open.
 Public Class RibbonOptionsJobTests
     Inherits FromTheRibbon

@@ -1,6 +1,6 @@
 Imports MailToFile365
 
-' M12: the view column button adds the archive column ("Arch. OK") to the current folder's view,
+' The view column button adds the archive column ("Arch. OK") to the current folder's view,
 ' and a second click takes it out again; each time after the user says yes.
 Public Class ViewColumnTests
     Inherits FromTheRibbon
