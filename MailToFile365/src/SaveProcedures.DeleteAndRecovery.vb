@@ -304,9 +304,9 @@ Partial Module SaveProcedures
             RecLines = Split(REG.RecoveryList, RecSeparator1)
             For RecIndex = LBound(RecLines) To UBound(RecLines)
                 RecValues = Split(RecLines(RecIndex), RecSeparator2)
-                If RecValues(LBound(RecValues)) Like OldFilename Then ' Always a first value, second is optional
+                If RecValues(LBound(RecValues)) = OldFilename Then ' Always a first value, second is optional
                     FoundOne = True ' Only then, compare method has found one
-                    If Not (RecValues(UBound(RecValues)) Like NewFilename) Then
+                    If Not (RecValues(UBound(RecValues)) = NewFilename) Then
                         RecLines(RecIndex) = OldFilename & RecSeparator2 & NewFilename
                         RecListChanged = True
                         Exit For

@@ -187,6 +187,18 @@ Public Class FilingTests
         Assert.StartsWith("piet@klant.nl*", CStr(INIRegistryLib.GetM2FRegValue(INIRegistryLib.M2FRegType.MailToFile_USER_SETTINGS, "EmailFolder", "")))
     End Sub
 
+    ' A file whose properties could not be written stands once on the recovery list, however often
+    ' it is filed again; filed names hold "[" and "]".
+    <Fact>
+    Public Sub AFiledNameStandsOnceOnTheRecoveryList()
+        Dim Filed As String = Path.Combine(Target, "Order 7 [«piet@klant.nl][2024-05-02 09.30.00].msg")
+        LanReg.REG().RecoveryList = ""
+        SaveProcedures.Add2RecoveryList(Filed, Filed & ".1")
+        SaveProcedures.Add2RecoveryList(Filed, Filed & ".2")
+        Assert.Equal(Filed & "*?*" & Filed & ".2", LanReg.REG().RecoveryList)
+        LanReg.REG().RecoveryList = ""
+    End Sub
+
     <Fact>
     Public Sub AttachmentsAreFiledBesideTheMailAndAMailNotKeptGoesToDeletedItems()
         Dim Mail As Object = Deliver("Prices", "prices.txt")
