@@ -229,6 +229,7 @@ Module AutoArchive
     ''' </summary>
     Private Function RunSingleRuleDoc(ByVal AARule As RuleType, Optional ByVal bMsg As Boolean = True) As Boolean
 
+        Dim RuleWord As Microsoft.Office.Interop.Word._Application = Nothing
         Dim RuleDoc As Microsoft.Office.Interop.Word.Document = Nothing
         Dim RuleDocTable As Microsoft.Office.Interop.Word.Table
         Dim slValue As List(Of String)
@@ -284,8 +285,9 @@ Module AutoArchive
             End If
 
             ' The rule document is opened read-only and closed without saving in the Finally
-            ' block.
-            RuleDoc = (New Microsoft.Office.Interop.Word.Application).Documents.Open(strRuleDocument, , True)
+            ' block, where its Word is quit.
+            RuleWord = New Microsoft.Office.Interop.Word.Application
+            RuleDoc = RuleWord.Documents.Open(strRuleDocument, , True)
             RuleDocTable = RuleDoc.Tables(1)
 
             slValue = New List(Of String)
@@ -330,6 +332,7 @@ Module AutoArchive
             Return False
         Finally
             If Not (RuleDoc Is Nothing) Then RuleDoc.Close(False)
+            If Not (RuleWord Is Nothing) Then RuleWord.Quit(False)
             RuleDoc = Nothing
             LogMethodTrace("RunSingleRuleDoc", False)
         End Try

@@ -1,12 +1,14 @@
 ' Stand-in for Word's object model (Microsoft.Office.Interop.Word): Documents.Open reads a .docx
 ' file (DocumentFormat.OpenXml) and offers its tables, rows and cells; a cell's Range.Text ends
-' with Word's end-of-cell marker (Chr(13) & Chr(7)) as in Word.
+' with Word's end-of-cell marker (Chr(13) & Chr(7)) as in Word. Each Application made stands for
+' a started Word, listed in Running until Quit ends it.
 Imports System.Runtime.InteropServices
 Imports W = DocumentFormat.OpenXml.Wordprocessing
 Imports DocumentFormat.OpenXml.Packaging
 
 Public Interface _Application
     ReadOnly Property Documents As Documents
+    Sub Quit(Optional SaveChanges As Object = Nothing, Optional OriginalFormat As Object = Nothing, Optional RouteDocument As Object = Nothing)
 End Interface
 
 <ComImport, Guid("00020970-0000-0000-C000-000000000046"), CoClass(GetType(ApplicationClass))>
@@ -18,7 +20,17 @@ End Interface
 Public Class ApplicationClass
     Implements Application
 
+    Public Shared ReadOnly Running As New List(Of ApplicationClass)
+
+    Public Sub New()
+        Running.Add(Me)
+    End Sub
+
     Public ReadOnly Property Documents As New Documents() Implements _Application.Documents
+
+    Public Sub Quit(Optional SaveChanges As Object = Nothing, Optional OriginalFormat As Object = Nothing, Optional RouteDocument As Object = Nothing) Implements _Application.Quit
+        Running.Remove(Me)
+    End Sub
 End Class
 
 Public Class Documents

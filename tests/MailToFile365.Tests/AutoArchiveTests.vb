@@ -48,6 +48,7 @@ Public Class AutoArchiveTests
         Dim RuleDoc As String = Path.Combine(Work, "Rules.docx")
         WriteRuleDoc(RuleDoc, "Offer", Target)
         Dim Inbox As String = Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderInbox).FolderPath
+        Dim WordsRunning As Integer = Microsoft.Office.Interop.Word.ApplicationClass.Running.Count
 
         Click("M2F_AutoArchive",
               Use(Of clsAutoArchive)(Sub(Form) Form.btnRulesAdd.PerformClick()),
@@ -65,6 +66,8 @@ Public Class AutoArchiveTests
         Assert.Equal("", String.Join(" | ", Unexpected))
         Assert.Equal(Inbox & "*False*" & Work & "*Rules.docx*Daily@07:30", StoredSetting("AA_Rules"))
         Assert.Single(Directory.GetFiles(Target, "*.msg", SearchOption.AllDirectories))
+        ' The Word that read the rule document is quit.
+        Assert.Equal(WordsRunning, Microsoft.Office.Interop.Word.ApplicationClass.Running.Count)
     End Sub
 
     ' Started from the screen, the timer runs each rule whose day and time have come, once a day.
