@@ -59,7 +59,8 @@ Public NotInheritable Class ThisAddIn
     Private Sub ThisAddIn_Shutdown() Handles Me.Shutdown
         Try
             LogLog("ThisAddIn_Shutdown...", CLogger.LogCommandType.StandardLog_Command)
-            ' The filing logic is disconnected before Outlook is told to quit.
+            ' The filing logic is disconnected before Outlook, its last window closed, is told to
+            ' quit.
             Call AddInDisconnect()
             ' Errors while dropping OLInspectors are swallowed so that Quit still runs.
             Try
@@ -68,8 +69,9 @@ Public NotInheritable Class ThisAddIn
 
             End Try
             ' Quit is called through the _Application interface because on Outlook.Application the
-            ' name Quit is both a method and an event, which makes a direct call ambiguous.
-            CType(OLInstance, Outlook._Application).Quit()
+            ' name Quit is both a method and an event, which makes a direct call ambiguous. An
+            ' add-in unloaded while Outlook's windows are open leaves Outlook running.
+            If OLInstance.Explorers.Count = 0 Then CType(OLInstance, Outlook._Application).Quit()
             OLInstance = Nothing
         Catch ex As Exception
             LogError(ex, "ThisAddIn_Shutdown")

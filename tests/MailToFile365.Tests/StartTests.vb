@@ -80,6 +80,14 @@ Public Class StartTests
         Assert.Null(PublicValues.Logger)
     End Sub
 
+    ' Unloaded while Outlook runs, the add-in leaves Outlook and its window open.
+    <Fact>
+    Public Sub AnAddInUnloadedLeavesOutlookOpen()
+        Host.Shutdown()
+        Assert.Equal(1, Host.Outlook.Explorers.Count)
+        Assert.False(Window.IsDisposed)
+    End Sub
+
     Public Overrides Sub Dispose()
         If Not Window.IsDisposed Then Window.Close()
         FolderManipulation.DestroyRDO_S()
