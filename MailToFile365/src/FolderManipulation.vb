@@ -238,7 +238,8 @@ Module FolderManipulation
         objFolder.GoToFirst()
 
         ' Each matching report is shown in a message box. After the loop, Message holds the last
-        ' row read, so the returned date is that message's SentOn.
+        ' row read, so the returned date is that message's SentOn; with no report it is Date's
+        ' default.
         Do
             R = objFolder.GetRow()
 
@@ -250,7 +251,7 @@ Module FolderManipulation
             End If
         Loop While IsNothing(R) = False
 
-        ReportDateTime = Message.SentOn
+        If Message IsNot Nothing Then ReportDateTime = Message.SentOn
 
 #End Region
 
