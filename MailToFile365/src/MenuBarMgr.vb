@@ -13,7 +13,8 @@ Module MenuBarMgr
     End Enum
     ''' <summary>
     ''' Specification for one button. Ranking is the 1-based target position on its bar. A nonzero
-    ''' PictureIndex only triggers pasting a face from the clipboard in MakeButton.
+    ''' PictureIndex gives the button a face in MakeButton: 101 the FileOpen image, any other the
+    ''' MailToFile image, as on the ribbon.
     ''' </summary>
     Public Structure M2F_Button
         Public Caption As String
@@ -300,7 +301,7 @@ L0:
                 ' and text are not kept.
                 Dim CurrentClip As System.Drawing.Image = My.Computer.Clipboard.GetImage
                 Dim CurrentClipText As String = My.Computer.Clipboard.GetText
-                My.Computer.Clipboard.Clear()
+                My.Computer.Clipboard.SetImage(If(Button_Specs.PictureIndex = 101, My.Resources.FileOpen, My.Resources.MailToFile))
                 LogValue(".PictureIndex", CStr(Button_Specs.PictureIndex))
                 .PasteFace()
                 My.Computer.Clipboard.Clear()
