@@ -108,8 +108,8 @@ Friend Class MailSave
 
     ''' <summary>
     ''' Needs the list constructor: with the parameterless one _PropNames is Nothing and the
-    ''' Count check below throws outside the Try. The elements are written from the values given
-    ''' to the constructor.
+    ''' Count check below throws outside the Try. The elements are named as in the constructor and
+    ''' written from the values in PropertyList.
     ''' </summary>
     Friend Function AddProperties(MsgName As String, PropertyList As List(Of String)) As Boolean
         ' The count must equal the number of element names, normally 17.
@@ -124,7 +124,7 @@ Friend Class MailSave
         ClearErrorMsg()
         Try
             For i = 0 To _PropNames.Count - 1
-                _XmlWriter.WriteElementString(_PropNames.Item(i).XmlName, _PropNames.Item(i).XmlValue)
+                _XmlWriter.WriteElementString(_PropNames.Item(i).XmlName, PropertyList.Item(i))
             Next
             Return True
         Catch ex As Exception
