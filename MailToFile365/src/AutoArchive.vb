@@ -653,9 +653,9 @@ Module AutoArchive
             End If
             Dim FoundOutlookFolder As Redemption.RDOFolder
             Try
-                ' The folder is looked up by its name (the path's last part) among the top folders of the store. Any exception here is
+                ' The folder is looked up by its whole path in the store, as a rule run does. Any exception here is
                 ' reported as folder not found.
-                FoundOutlookFolder = theRDOStore.GetDefaultFolder(Redemption.rdoDefaultFolders.olFolderInbox).Parent.Folders(Mid(OutlookFolder, InStrRev(OutlookFolder, "\") + 1))
+                If GetOutlookFolder(getMAPI.GetStoreFromID(theRDOStore.EntryID), OutlookFolder) Is Nothing Then Throw New Exception("Folder not found")
             Catch ex As Exception
                 If bMsg Then
                     MsgBox("Outlook folder not found in Store " & theOutlookStore, MsgBoxStyle.Exclamation, "MailToFile")

@@ -43,6 +43,18 @@ Public Class AutoArchiveTests
         End Using
     End Sub
 
+    ' The rule screen filled in for Folder, the document Rules.docx in Work, daily at 07:30, and
+    ' saved.
+    Private Function RuleOn(Folder As String) As Func(Of Windows.Forms.Form, Boolean)
+        Return Use(Of clsArchiveRule)(Sub(Form)
+                                          Form.OutlookFolder = Folder
+                                          Form.RuleDocFolder = Work
+                                          Form.RuleDocName = "Rules.docx"
+                                          Form.ScheduledDayTime = "Daily@07:30"
+                                          Form.btnSave.PerformClick()
+                                      End Sub)
+    End Function
+
     <Fact>
     Public Sub ARuleAddedAndRunNowFilesTheMailItsDocumentNames()
         Dim RuleDoc As String = Path.Combine(Work, "Rules.docx")
@@ -52,13 +64,7 @@ Public Class AutoArchiveTests
 
         Click("M2F_AutoArchive",
               Use(Of clsAutoArchive)(Sub(Form) Form.btnRulesAdd.PerformClick()),
-              Use(Of clsArchiveRule)(Sub(Form)
-                                         Form.OutlookFolder = Inbox
-                                         Form.RuleDocFolder = Work
-                                         Form.RuleDocName = "Rules.docx"
-                                         Form.ScheduledDayTime = "Daily@07:30"
-                                         Form.btnSave.PerformClick()
-                                     End Sub),
+              RuleOn(Inbox),
               Use(Of clsAutoArchive)(Sub(Form)
                                          Form.dgvRules.Rows(0).Selected = True
                                          Form.btnArchiveSelected.PerformClick()
@@ -68,6 +74,20 @@ Public Class AutoArchiveTests
         Assert.Single(Directory.GetFiles(Target, "*.msg", SearchOption.AllDirectories))
         ' The Word that read the rule document is quit.
         Assert.Equal(WordsRunning, Microsoft.Office.Interop.Word.ApplicationClass.Running.Count)
+    End Sub
+
+    ' A rule may name a folder below the store's top folders.
+    <Fact>
+    Public Sub ARuleOnASubfolderIsSaved()
+        WriteRuleDoc(Path.Combine(Work, "Rules.docx"), "Offer", Target)
+        Dim Clients As String = Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderInbox).Folders.Add("Clients").FolderPath
+
+        Click("M2F_AutoArchive",
+              Use(Of clsAutoArchive)(Sub(Form) Form.btnRulesAdd.PerformClick()),
+              RuleOn(Clients),
+              Use(Of clsAutoArchive)(Sub(Form) Form.btnSaveClose.PerformClick()))
+        Assert.Equal("", String.Join(" | ", Unexpected))
+        Assert.Equal(Clients & "*False*" & Work & "*Rules.docx*Daily@07:30", StoredSetting("AA_Rules"))
     End Sub
 
     ' Started from the screen, the timer runs each rule whose day and time have come, once a day.
